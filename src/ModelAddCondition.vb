@@ -60,7 +60,7 @@ Class ModelAddCondition
     ''' Only a layer code restriction can report a group. A bcode restriction listing the same group
     ''' still gives False.
     ''' </summary>
-    ReadOnly Property GroupUsed(GroupId As Integer) As Boolean
+    Default ReadOnly Property GroupUsed(GroupId As Integer) As Boolean
         Get
             If ConditionParameters Is Nothing OrElse Not TypeOf ConditionParameters Is ModelLcodeRestriction Then Return False
             Dim lcoderestr As ModelLcodeRestriction = ConditionParameters

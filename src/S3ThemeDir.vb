@@ -306,12 +306,6 @@ Friend Class ThemeDir
             IO.File.Copy(PrjSrcPath, PrjDscPath)
         End If
     End Sub
-    Private Declare Function shtGetGeometryType Lib "shptools.dll" (ByVal TestFileName As String) As Short
-    Private Declare Function shtDisjointPolys Lib "shptools.dll" (ByVal PolyFileName As String, ByVal BndsFileName As String, ByVal FilterField As String, ByVal FilterList As String) As Integer
-    Private Declare Function shtTopologyValidation Lib "shptools.dll" (ByVal TestFileName As String, ByVal ErrFileName As String, ByVal ErrorTypeAtr As String, ByVal MessageAtr As String, ByVal XAtr As String, ByVal YAtr As String, ByVal FilterField As String, ByVal FilterList As String) As Integer
-    Private Declare Function shtBufferValidation Lib "shptools.dll" (ByVal TestFileName As String, ByVal ErrFileName As String, ByVal Buffer As Double, ByVal FilterField As String, ByVal FilterList As String) As Integer
-    Private Declare Function shtIntersectPolys Lib "shptools.dll" (ByVal TestFileName As String, ByVal ErrFileName As String, ByVal Buffer As Double, ByVal IdField As String, ByVal FilterField As String, ByVal FilterList As String) As Integer
-    Private Declare Function shtTestBoundaries Lib "shptools.dll" (ByVal MasterFileName As String, ByVal TestFileName As String, ByVal ErrFileName As String, ByVal Buffer As Double, ByVal MasterFilterField As String, ByVal MasterFilterList As String, ByVal TestFilterField As String, ByVal TestFilterList As String) As Integer
 
     ''' <summary>Формирует ошибки третьего этапа тестирования</summary>
     Public Sub SetErrorsPhase3(testPar As BackGroundParameter)
@@ -492,9 +486,6 @@ Friend Class ThemeDir
         Return resDirect
     End Function
 
-    Private Declare Sub shtCloseShapeFile Lib "shptools.dll" (ByVal handle As Integer)
-    Private Declare Function shtOpenShapeFile Lib "shptools.dll" (ByVal TestFileName As String) As Integer
-    Private Declare Function shtIsShapeEmpty Lib "shptools.dll" (ByVal handle As Integer, ByVal Index As Integer) As Short
 End Class
 
 Friend Class AddTableDirs

@@ -150,7 +150,7 @@ Friend Class ThemeRefObjects
     ''' </summary>
     ''' <param name="root"></param>
     ''' <param name="myModel">Модель-владелец (для вывода сообщения об ошибке)</param>
-    Friend Function Fill(ByVal root As XElement, ByVal myModel As ModelDef) As Boolean
+    Public Function Fill(ByVal root As XElement, ByVal myModel As ModelDef) As Boolean
 
         Dim res As Boolean = False
         Dim itm As XElement = Nothing
@@ -305,7 +305,7 @@ Friend Class ThemeObjLink
     ''' </summary>
     ''' <param name="root"></param>
     ''' <param name="myModel">Модель-владелец (для вывода сообщения об ошибке)</param>
-    Friend Function Fill(ByVal root As XElement, ByVal myModel As ModelDef) As Boolean
+    Public Function Fill(ByVal root As XElement, ByVal myModel As ModelDef) As Boolean
 
         Dim res As Boolean = False
         Dim itm As XElement = Nothing
