@@ -16,8 +16,8 @@ Namespace Global.MapTools
             FTInvalid
         End Enum
 
-        <DllImport(LibShp, CharSet:=CharSet.Ansi)>
-        Public Shared Function DBFOpen(ByVal szDBFFile As String, ByVal szAccess As String) As IntPtr
+        <DllImport(LibShp, EntryPoint:="DBFOpen", CharSet:=CharSet.Ansi)>
+        Private Shared Function NativeOpen(ByVal szDBFFile As String, ByVal szAccess As String) As IntPtr
         End Function
         <DllImport(LibShp)>
         Public Shared Sub DBFClose(ByVal hDBF As IntPtr)
@@ -43,6 +43,11 @@ Namespace Global.MapTools
         End Function
         <DllImport(LibShp, EntryPoint:="DBFReadLogicalAttribute")>
         Private Shared Function NativeReadLogical(ByVal hDBF As IntPtr, ByVal iShape As Integer, ByVal iField As Integer) As IntPtr
+        End Function
+
+        ''' <summary>The program joins paths with "\", which the C library would take literally.</summary>
+        Public Shared Function DBFOpen(ByVal szDBFFile As String, ByVal szAccess As String) As IntPtr
+            Return NativeOpen(szDBFFile.Replace("\"c, IO.Path.DirectorySeparatorChar), szAccess)
         End Function
 
         Public Shared Function DBFGetFieldInfo(ByVal hDBF As IntPtr, ByVal iField As Integer, ByVal FieldName As System.Text.StringBuilder, ByRef Width As Integer, ByRef Decimals As Integer) As DBFFieldType
