@@ -13,6 +13,11 @@ Public Class CheckTests
         Assert.Equal({"MissingComponent Tect"}, AllErrors(Par))
         Assert.Equal(1, Par.TestModels(0).kErrors)
         Assert.Equal(TestModelStatus.TstStatus.FullyProcessed, Par.TestModels(0).TestStatus)
-        Assert.True(File.Exists(Path.Combine(Root, "Res", "Результаты верификации ЦМ N37", "Протокол верификации ЦМ N37.doc")))
+        Dim Report As String = File.ReadAllText(Path.Combine(Root, "Res", "Результаты верификации ЦМ N37", "Протокол верификации ЦМ N37.doc"))
+        Report = Text.RegularExpressions.Regex.Replace(Report, "\\u(-?\d+)\?", Function(m) ChrW(CInt(m.Groups(1).Value)))
+        Assert.StartsWith("{\rtf1", Report)
+        Assert.Contains("СОСТАВ ЦИФРОВОЙ МОДЕЛИ", Report)
+        Assert.Matches("Общее число обнаруженных ошибок:}{[^}]* 1}", Report)
+        Assert.Contains("Tect", Report)
     End Sub
 End Class
