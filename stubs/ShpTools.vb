@@ -60,8 +60,7 @@ Module ShpTools
             Options.AddNumericDoubleField(DbfName(XAtr))
             Options.AddNumericDoubleField(DbfName(YAtr))
             Dim Res As New List(Of Object())
-            For Each Shape In ReadShapes(TestFileName, FilterField, FilterList)
-                If Shape.Value Is Nothing OrElse Shape.Value.IsEmpty Then Continue For
+            For Each Shape In NonEmptyShapes(TestFileName, FilterField, FilterList)
                 Dim Err = New NetTopologySuite.Operation.Valid.IsValidOp(Shape.Value).ValidationError
                 If Err IsNot Nothing Then
                     Dim At As Coordinate = If(Err.Coordinate, Shape.Value.Coordinate)
@@ -86,9 +85,8 @@ Module ShpTools
             Dim Mitre As New NetTopologySuite.Operation.Buffer.BufferParameters With {
                 .JoinStyle = NetTopologySuite.Operation.Buffer.JoinStyle.Mitre, .MitreLimit = 1000}
             Dim Res As New List(Of Object())
-            For Each Shape In ReadShapes(TestFileName, FilterField, FilterList)
+            For Each Shape In NonEmptyShapes(TestFileName, FilterField, FilterList)
                 Dim g As Geometry = Shape.Value
-                If g Is Nothing OrElse g.IsEmpty Then Continue For
                 Dim Opened As Geometry = g.Buffer(-Buffer, Mitre).Buffer(Buffer, Mitre)
                 Dim Lost As Geometry = If(Opened.IsEmpty, g, g.Difference(Opened))
                 If Lost.Area > Buffer * Buffer * 0.000001 Then Res.Add({Polygons(Lost), Shape.Key})
@@ -108,7 +106,7 @@ Module ShpTools
             Dim Options As New Shapefiles.Writers.ShapefileWriterOptions(ShapeType.Polygon)
             Options.AddNumericInt32Field(DbfName(IdField))
             Options.AddNumericInt32Field(DbfName(IdField + "2"))
-            Dim Shapes = ReadShapes(TestFileName, FilterField, FilterList).FindAll(Function(s) s.Value IsNot Nothing AndAlso Not s.Value.IsEmpty)
+            Dim Shapes = NonEmptyShapes(TestFileName, FilterField, FilterList)
             Dim Res As New List(Of Object())
             For i = 0 To Shapes.Count - 1
                 For j = i + 1 To Shapes.Count - 1
@@ -135,14 +133,13 @@ Module ShpTools
             Dim Zone As Geometry = Nothing
             If MasterFileName <> "" Then
                 Dim MasterLines As New List(Of Geometry)
-                For Each Shape In ReadShapes(MasterFileName, MasterFilterField, MasterFilterList)
-                    If Shape.Value IsNot Nothing AndAlso Not Shape.Value.IsEmpty Then MasterLines.Add(Lines(Shape.Value))
+                For Each Shape In NonEmptyShapes(MasterFileName, MasterFilterField, MasterFilterList)
+                    MasterLines.Add(Lines(Shape.Value))
                 Next
                 Zone = NetTopologySuite.Operation.Union.UnaryUnionOp.Union(MasterLines).Buffer(Buffer)
             End If
             Dim Res As New List(Of Object())
-            For Each Shape In ReadShapes(TestFileName, TestFilterField, TestFilterList)
-                If Shape.Value Is Nothing OrElse Shape.Value.IsEmpty Then Continue For
+            For Each Shape In NonEmptyShapes(TestFileName, TestFilterField, TestFilterList)
                 Dim Uncovered As Geometry = Lines(Shape.Value)
                 If Zone IsNot Nothing Then
                     Dim Pieces = Lines(Uncovered.Difference(Zone)).Geometries.Where(Function(p) p.Length >= Buffer)
@@ -182,6 +179,10 @@ Module ShpTools
             End While
         End Using
         Return Res
+    End Function
+
+    Private Function NonEmptyShapes(ByVal FileName As String, ByVal FilterField As String, ByVal FilterList As String) As List(Of KeyValuePair(Of Integer, Geometry))
+        Return ReadShapes(FileName, FilterField, FilterList).FindAll(Function(s) s.Value IsNot Nothing AndAlso Not s.Value.IsEmpty)
     End Function
 
     ''' <summary>Each record is its geometry followed by the values of the fields in order.</summary>

@@ -3,6 +3,9 @@ Imports NetTopologySuite.IO.Esri
 Imports NetTopologySuite.IO.Esri.Dbf
 Imports NetTopologySuite.IO.Esri.Dbf.Fields
 
+' Windows Forms under Mono takes one form at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Writes small models and their rules into a temp folder and runs a check as Form1 runs it.
 ''' The model: component Geol (legend leg_Geol.dbf, one sub component in its own folder, not
