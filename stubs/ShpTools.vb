@@ -8,7 +8,6 @@
 ' (no file is written) and otherwise the number of records written.
 Imports NetTopologySuite.Geometries
 Imports NetTopologySuite.IO.Esri
-Imports NetTopologySuite.IO.Esri.Dbf.Fields
 
 Module ShpTools
     Private OpenedFiles As New Dictionary(Of Integer, List(Of KeyValuePair(Of Integer, Geometry)))
