@@ -60,7 +60,7 @@ Namespace Global.Aspose.Words
                     Select Case ch
                         Case "\"c, "{"c, "}"c : rtf.Append("\" & ch)
                         Case ChrW(0) To ChrW(127) : rtf.Append(ch)
-                        Case Else : rtf.Append("\u" & CShort(AscW(ch)) & "?")
+                        Case Else : rtf.Append("\u" & If(AscW(ch) > 32767, AscW(ch) - 65536, AscW(ch)) & "?")
                     End Select
                 Next
                 rtf.Append("}")
