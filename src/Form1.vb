@@ -543,7 +543,9 @@ nD:
                 Parameters.MyReport = Nothing
             End If
 
-            Parameters.MyTmpShapes.DeleteTmpDirs()
+            If Not Parameters.MyTmpShapes Is Nothing Then
+                Parameters.MyTmpShapes.DeleteTmpDirs()
+            End If
 
             'стереть временные файлы
 
