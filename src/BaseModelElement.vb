@@ -426,7 +426,7 @@ Friend Class AttrMarkerFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelAttrMarkerFieldDef)
         MyBase.New(_ModelAttr)
-        TrasnslateModelBaseConditions(_ModelAttr.AddConditions)
+        TrasnslateModelNumConditions(_ModelAttr.AddConditions)
     End Sub
 
     Public Overrides Sub SplTest(ByVal fRowField As RowField, Optional ByVal Cond As AddCondition = Nothing)

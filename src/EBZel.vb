@@ -159,6 +159,8 @@ Class EBZel
             For irec = 0 To num - 1
                 Dim Ind As Integer
                 Ind = F.GetInt()
+                ' A group written as -1 was not in the list and is not read back.
+                If Ind < 0 Then Continue For
                 _gr = GroupsList(Ind)
                 obj.BcodeGroups.Add(_gr)
             Next

@@ -334,7 +334,7 @@ WTM00:
             NameError = True
         Else
             ModelNom = vNameSplit(0).ToUpper                                        ' Проверяем первую часть секции, что это допустимая буква
-            If ("HIJKLMNOPQRSTU").Contains(ModelNom) Then
+            If ModelNom.Length = 1 AndAlso ("HIJKLMNOPQRSTU").Contains(ModelNom) Then
                 Dim Nmb As Integer
 
                 For k As Integer = 1 To vNameSplit.Length - 1
@@ -471,8 +471,8 @@ nD:
             CType(sender, System.ComponentModel.BackgroundWorker)
 
         ' DoTest runs on the worker thread and must not touch controls. All screen updates go
-        ' through ReportProgress, and the progress handler reads Parameters rather than the event
-        ' args, so the worker must be given this same instance.
+        ' through ReportProgress, and the progress handler reads Parameters for everything but the
+        ' return code, so the worker must be given this same instance.
         e.Result = DoTest(CType(e.Argument, BackGroundParameter), worker, e)
 
     End Sub
@@ -482,7 +482,7 @@ nD:
         ByVal e As System.ComponentModel.ProgressChangedEventArgs) _
         Handles backgroundWorker1.ProgressChanged
 
-        Select Case Parameters.ProgressRetCode
+        Select Case e.UserState
             Case -1
                 ModelPathTextBox.Text = Parameters.ModelPath
                 ModelPathLabel.Text = "ЦМ (" + Trim(Str(Parameters.kTestModel)) + " из " + Trim(Str(Parameters.TestModels.Count)) + ")"
@@ -829,16 +829,16 @@ nD:
 
     ''' <summary>
     ''' The reported percentage is always 0. The real values travel in Parameters fields, and
-    ''' RetCode picks the handler branch: -1 starts a new model, -2 only refreshes, 0 updates bars
-    ''' and labels. Each call blocks the worker for Milliseconds, so every report costs at least
-    ''' that long.
+    ''' RetCode, sent with the report itself so that a later call cannot overwrite it, picks the
+    ''' handler branch: -1 starts a new model, -2 only refreshes, 0 updates bars and labels. Each
+    ''' call blocks the worker for Milliseconds, so every report costs at least that long.
     ''' </summary>
     Private Sub ReportProgressAndSleep(ByVal worker As System.ComponentModel.BackgroundWorker, _
                                        Optional ByVal Milliseconds As Integer = 10, _
                                        Optional ByVal RetCode As Integer = 0)
 
         Parameters.ProgressRetCode = RetCode
-        worker.ReportProgress(0)
+        worker.ReportProgress(0, RetCode)
         System.Threading.Thread.Sleep(Milliseconds)
 
     End Sub

@@ -71,6 +71,8 @@ Class AXIS
         ctrl.fIndx = ctrl.fIndxNew
         Name = New NamePar(ctrl)
         If ctrl.ErrIndx >= 0 Then Exit Sub
+        ctrl.ReadDelimiter(False, True)
+        If ctrl.ErrIndx >= 0 Then Exit Sub
         ' The direction is read as raw text up to the next "]" rather than through NamePar. It
         ' must equal one of the seven keywords exactly, so any added spaces make it fail.
         Dim pos As Integer = ctrl.WKTString.IndexOf("]", ctrl.fIndx)

@@ -574,6 +574,7 @@ Class ModelAttrDef
         res.FieldModelType = String2ModelFieldType(ModelDef.xmlReadString(root, "type"), FlagError)
         If FlagError Then
             myModel.ErrTxt = "Недопустимое значение параметра type в элементе " & root.Name.LocalName
+            Return Nothing
         End If
 
         ' String2FieldRoleType clears FlagError on entry, so the flag left by the type conversion
@@ -581,6 +582,7 @@ Class ModelAttrDef
         res.FieldRole = String2FieldRoleType(ModelDef.xmlReadString(root, "role"), FlagError)
         If FlagError Then
             myModel.ErrTxt = "Недопустимое значение параметра role в элементе " & root.Name.LocalName
+            Return Nothing
         End If
 
 
@@ -734,6 +736,10 @@ Class ModelAttrDef
                 Return New ModelLegIndexFieldDef(sname, FieldModelType, bMultiField, scomment, conditions, FieldRole, conditions1)
             Case ModelFieldType.MTText
                 Return New ModelMTTextFieldDef(sname, FieldModelType, bMultiField, scomment, conditions, FieldRole, conditions1)
+            Case ModelFieldType.LegText
+                Return New ModelLegTextFieldDef(sname, FieldModelType, bMultiField, scomment, conditions, FieldRole, conditions1)
+            Case ModelFieldType.AttrIdObj
+                Return New ModelAttrIdObjFieldDef(sname, FieldModelType, bMultiField, scomment, conditions, FieldRole, conditions1)
             Case Else
                 Return Nothing
         End Select

@@ -144,18 +144,22 @@ Class ModelDef
 
     Function Test() As Boolean
         Dim res As Boolean = True
-        For Each simpleClass In MyEBZ.BcodeClasses
-        Next
-        For Each gr In MyEBZ.Groups
-        Next
-        For Each comp In ComponentDefs
-            For Each pac In comp.BasePackageDefs
+        If MyEBZ IsNot Nothing Then
+            For Each simpleClass In MyEBZ.BcodeClasses
             Next
-            For Each subComp In comp.SubComponents
-                For Each ppac In subComp.PackageDefs
+            For Each gr In MyEBZ.Groups
+            Next
+        End If
+        If ComponentDefs IsNot Nothing Then
+            For Each comp In ComponentDefs
+                For Each pac In comp.BasePackageDefs
+                Next
+                For Each subComp In comp.SubComponents
+                    For Each ppac In subComp.PackageDefs
+                    Next
                 Next
             Next
-        Next
+        End If
         Return res
     End Function
 
@@ -284,9 +288,9 @@ Class ModelDef
 
     Shared Function string2dbl(ByVal srcValue As String, ByRef resValue As Double) As String
         Try
-            ' The dot is turned into a comma, so "1.5" becomes "1,5" before CDbl. CDbl uses the
-            ' current culture, so this reads 1.5 only where the comma is the decimal separator.
-            resValue = CDbl(Trim(srcValue.Replace(".", ",")))
+            ' The comma is turned into a dot and the text is read in the invariant culture, so
+            ' "1.5" and "1,5" both give 1.5 whatever the current culture.
+            resValue = Double.Parse(Trim(srcValue.Replace(",", ".")), Globalization.CultureInfo.InvariantCulture)
             Return ""
         Catch ex As Exception
             Return "ошибка в формате числа"

@@ -65,8 +65,8 @@ Class ModelNumDef
     ReadOnly Property IsEqual(numef As ModelNumDef) As Boolean
         Get
             ' The late-bound comparison works on numeric value, so an Integer 5 equals a Double
-            ' 5.0.
-            Return Not (Min <> numef.Min OrElse Max <> numef.Max)
+            ' 5.0. It takes Nothing for 0, so an unset bound must match an unset bound first.
+            Return Not ((Min Is Nothing) <> (numef.Min Is Nothing) OrElse (Max Is Nothing) <> (numef.Max Is Nothing) OrElse Min <> numef.Min OrElse Max <> numef.Max)
         End Get
     End Property
 

@@ -801,7 +801,7 @@ Class Report
             b.Font.Color = Drawing.Color.Gray
             b.Font.Size = 10
             b.Font.Bold = True
-            b.Write(tLevel.ToStr(""))
+            b.Write(tLevel.ToStr(AddTable.TabTypePrefix()))
             b.Write(" ")
             b.Font.Color = Drawing.Color.Blue
             b.Font.Size = 12

@@ -62,8 +62,11 @@ Class RowFieldDef
                 Case ModelAttrDef.ModelFieldType.AttrCell, ModelAttrDef.ModelFieldType.AttrText
                     RetV.Add(SrcType.tStr)
 
-                Case ModelAttrDef.ModelFieldType.AttrInt, ModelAttrDef.ModelFieldType.AttrDbl, _
-                    ModelAttrDef.ModelFieldType.AttraDbl
+                Case ModelAttrDef.ModelFieldType.AttrInt, ModelAttrDef.ModelFieldType.AttrDbl
+                    RetV.Add(SrcType.tInt)
+                    RetV.Add(SrcType.tDbl)
+
+                Case ModelAttrDef.ModelFieldType.AttraDbl
                     RetV.Add(SrcType.tStr)
 
                 Case ModelAttrDef.ModelFieldType.AttrAzimuth

@@ -220,6 +220,7 @@ Friend Class ThemeDir
             If res < 0 Then
                 ' если возникла ошибка
                 MsgBox("Ошибка в программе shtIsShapeEmpty", MsgBoxStyle.Critical)
+                shtCloseShapeFile(handle)
                 Exit Sub
             ElseIf res > 0 Then
                 flag = True
@@ -463,6 +464,10 @@ Friend Class ThemeDir
         If FlagNoNotIntersect Then
             ErrName2 = ShapeFile.MyParent + "\" + ShapeFile.MyName + ".SHP"
             res = shtTestBoundaries("", ErrName2, ErrName1, Buf, "OID", "", SrcFilterAttrName, SrcGrFilter)
+            If res < 0 Then
+                MsgBox("Ошибка в программе shtTestBoundaries", MsgBoxStyle.Critical)
+                Exit Sub
+            End If
         End If
         ' Reached only when no test returned 0. ErrName1 then holds the last output, and every
         ' non-zero result was positive.

@@ -376,6 +376,8 @@ Friend Class NameTemplate
                     Catch ex As Exception
                         Return Nothing
                     End Try
+                Case Else
+                    Return Nothing
             End Select
             If Not Obligate Then
                 Try

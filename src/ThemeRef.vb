@@ -234,7 +234,7 @@ Friend Class ThemeRefObjects
         res = New XElement(root)
 
         'ThemeRef
-        res.Add(TREF.putXML())
+        If TREF IsNot Nothing Then res.Add(TREF.putXML())
 
         'bcodeClassIds
         Dim el As XElement = New XElement("bcodeClassIds")
@@ -528,7 +528,7 @@ Friend Class ThemeAllObjLinks
                     Dim del As Boolean = False
                     For Each delThem In delThemes
                         ' A match needs all three fields, the same test as ThemeRef.IsEqual.
-                        If reftheme.TREF.FlagTopo = delThem.FlagTopo AndAlso _
+                        If reftheme.TREF IsNot Nothing AndAlso reftheme.TREF.FlagTopo = delThem.FlagTopo AndAlso _
                             reftheme.TREF.PackageDefID = delThem.PackageDefID AndAlso _
                                 reftheme.TREF.ThemeDefID = delThem.ThemeDefID Then
                             del = True

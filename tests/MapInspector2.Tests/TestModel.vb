@@ -53,10 +53,11 @@ Module TestModel
         End Using
     End Sub
 
-    Function ThemeXml(Id As Integer, BaseName As String, GeomType As String, Optional Borders As XElement = Nothing) As XElement
+    Function ThemeXml(Id As Integer, BaseName As String, GeomType As String, Optional Borders As XElement = Nothing, Optional Attributes As XElement() = Nothing) As XElement
         Return <theme><id><%= Id %></id><mandatoryFlag>true</mandatoryFlag><baseName><%= BaseName %></baseName>
                    <geometryType><%= GeomType %></geometryType><role>GeoObjects</role><serviceObjectsFlag>false</serviceObjectsFlag>
-                   <attributes><LcodeRefField><name>L_CODE</name><multiField>false</multiField><type>LcodeRefField</type><role>classifying</role></LcodeRefField></attributes>
+                   <attributes><LcodeRefField><name>L_CODE</name><multiField>false</multiField><type>LcodeRefField</type><role>classifying</role></LcodeRefField>
+                       <%= Attributes %></attributes>
                    <%= Borders %></theme>
     End Function
 
@@ -99,9 +100,9 @@ Module TestModel
     End Function
 
     ''' <summary>Runs DoTest on one model as the background worker of Form1 does.</summary>
-    Function RunCheck(Root As String, ModelPath As String, Optional FlagTestGeometry As Boolean = False) As BackGroundParameter
+    Function RunCheck(Root As String, ModelPath As String, Optional FlagTestGeometry As Boolean = False, Optional FlagRigorousTypeCheck As Boolean = False) As BackGroundParameter
         Dim Form As New Form1
-        Dim Par As New BackGroundParameter(FlagTestGeometry, 0.01, False, False)
+        Dim Par As New BackGroundParameter(FlagTestGeometry, 0.01, False, FlagRigorousTypeCheck)
         Par.EBZFilePath = Path.Combine(Root, "Test.vdl")
         Par.EBZPath = Root
         Par.MapInspectorCnfPath = Path.Combine(Root, "Test Rules.xml")
