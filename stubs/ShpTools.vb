@@ -1,5 +1,5 @@
 ' Stand-in for shptools.dll, a native Windows library that is not to be had: the functions
-' S3ThemeDir calls, with the names and signatures of their Declare lines, doing the work with
+' ThemeDir calls, with the names and signatures of their Declare lines, doing the work with
 ' NetTopologySuite and NetTopologySuite.IO.Esri.Shapefile.
 ' FilterField "OID" means the 0-based record number; FilterList is "" for all records, else
 ' record numbers joined by ",". Every output is a shapefile (.SHP, .SHX, .DBF) with an integer
