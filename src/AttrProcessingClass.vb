@@ -397,7 +397,7 @@ Friend Class AttrLcodeRefFieldDef
         MyBase.New(_ModelAttr)
         ' Special codes are let through only when the theme flag is set and this field has the
         ' classifying role.
-        FlagSplLcode = (myTheme_FlagSplLcode AndAlso _ModelAttr.FieldRole = ModelAttrDef.FieldRoleType.Сlassifying)
+        FlagSplLcode = (myTheme_FlagSplLcode AndAlso _ModelAttr.FieldRole = ModelAttrDef.FieldRoleType.Classifying)
         TrasnslateModelLcodeConditions(_ModelAttr.AddConditions, MyLegend)
     End Sub
 

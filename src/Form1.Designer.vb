@@ -66,7 +66,7 @@ Partial Class Form1
         Me.Panel4 = New System.Windows.Forms.Panel()
         Me.PackTestLabel_0 = New System.Windows.Forms.Label()
         Me.PackTestLabel = New System.Windows.Forms.Label()
-        Me.сPanel = New System.Windows.Forms.Panel()
+        Me.cPanel = New System.Windows.Forms.Panel()
         Me.ComponentTestLabel_0 = New System.Windows.Forms.Label()
         Me.ComponentTestLabel = New System.Windows.Forms.Label()
         Me.Panel3 = New System.Windows.Forms.Panel()
@@ -80,7 +80,7 @@ Partial Class Form1
         Me.Panel1.SuspendLayout()
         Me.Panel5.SuspendLayout()
         Me.Panel4.SuspendLayout()
-        Me.сPanel.SuspendLayout()
+        Me.cPanel.SuspendLayout()
         Me.Panel3.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -439,7 +439,7 @@ Partial Class Form1
         Me.Panel1.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
         Me.Panel1.Controls.Add(Me.Panel5)
         Me.Panel1.Controls.Add(Me.Panel4)
-        Me.Panel1.Controls.Add(Me.сPanel)
+        Me.Panel1.Controls.Add(Me.cPanel)
         Me.Panel1.Controls.Add(Me.Panel3)
         Me.Panel1.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.Panel1.Location = New System.Drawing.Point(0, 569)
@@ -507,16 +507,16 @@ Partial Class Form1
         Me.PackTestLabel.TabIndex = 0
         Me.PackTestLabel.Text = "TOPO_З"
         '
-        'сPanel
+        'cPanel
         '
-        Me.сPanel.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
-        Me.сPanel.Controls.Add(Me.ComponentTestLabel_0)
-        Me.сPanel.Controls.Add(Me.ComponentTestLabel)
-        Me.сPanel.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.сPanel.Location = New System.Drawing.Point(150, 0)
-        Me.сPanel.Name = "сPanel"
-        Me.сPanel.Size = New System.Drawing.Size(647, 25)
-        Me.сPanel.TabIndex = 1
+        Me.cPanel.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
+        Me.cPanel.Controls.Add(Me.ComponentTestLabel_0)
+        Me.cPanel.Controls.Add(Me.ComponentTestLabel)
+        Me.cPanel.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.cPanel.Location = New System.Drawing.Point(150, 0)
+        Me.cPanel.Name = "cPanel"
+        Me.cPanel.Size = New System.Drawing.Size(647, 25)
+        Me.cPanel.TabIndex = 1
         '
         'ComponentTestLabel_0
         '
@@ -601,8 +601,8 @@ Partial Class Form1
         Me.Panel5.PerformLayout()
         Me.Panel4.ResumeLayout(False)
         Me.Panel4.PerformLayout()
-        Me.сPanel.ResumeLayout(False)
-        Me.сPanel.PerformLayout()
+        Me.cPanel.ResumeLayout(False)
+        Me.cPanel.PerformLayout()
         Me.Panel3.ResumeLayout(False)
         Me.Panel3.PerformLayout()
         Me.ResumeLayout(False)
@@ -637,7 +637,7 @@ Partial Class Form1
     Friend WithEvents kErrLabel As System.Windows.Forms.Label
     Friend WithEvents Panel3 As System.Windows.Forms.Panel
     Friend WithEvents ProcessPhaseLabel As System.Windows.Forms.Label
-    Friend WithEvents сPanel As System.Windows.Forms.Panel
+    Friend WithEvents cPanel As System.Windows.Forms.Panel
     Friend WithEvents ComponentTestLabel As System.Windows.Forms.Label
     Friend WithEvents Panel5 As System.Windows.Forms.Panel
     Friend WithEvents ThemeTestLabel As System.Windows.Forms.Label

@@ -57,7 +57,7 @@ Class ModelAttrDef
     End Enum
     Public Enum FieldRoleType
         Ordinary
-        Сlassifying
+        Classifying
         Identifying
         Classifying1 ' помечает поле, классифицирующее объекты некоторого типа
     End Enum
@@ -382,7 +382,7 @@ Class ModelAttrDef
     Public Shared Function FieldRoleType2String(val As FieldRoleType) As String
         Select Case val
             Case FieldRoleType.Classifying1 : Return "classifying_1"
-            Case FieldRoleType.Сlassifying : Return "classifying"
+            Case FieldRoleType.Classifying : Return "classifying"
             Case FieldRoleType.Identifying : Return "identifying"
             Case FieldRoleType.Ordinary : Return "ordinary"
             Case Else : Return "ERROR"
@@ -396,7 +396,7 @@ Class ModelAttrDef
         FlagError = False
         Dim s As String = Trim(val)
         If s = "classifying_1" Then Return FieldRoleType.Classifying1
-        If s = "classifying" Then Return FieldRoleType.Сlassifying
+        If s = "classifying" Then Return FieldRoleType.Classifying
         If s = "identifying" Then Return FieldRoleType.Identifying
         If s = "ordinary" Then Return FieldRoleType.Ordinary
         FlagError = True

@@ -38,7 +38,7 @@ Friend Class ModelLegBcodeFieldDef
     Inherits ModelAttrDef
 
     Public Sub New(Optional CondPar As ModelBcodeRestriction = Nothing)
-        MyBase.New("B_code", ModelFieldType.LegBcode, False, "Код УЗ по ЭБЗ в легенде", Nothing, FieldRoleType.Сlassifying, Nothing)
+        MyBase.New("B_code", ModelFieldType.LegBcode, False, "Код УЗ по ЭБЗ в легенде", Nothing, FieldRoleType.Classifying, Nothing)
         ' The condition is added even when CondPar is Nothing, so the field stays obligate
         ' without a restriction.
         AddConditions.Add(New ModelLegBcodeCondition(0, ModelAddCondition.FieldObligateType.ObligateField, CondPar))

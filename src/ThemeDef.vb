@@ -147,7 +147,7 @@ Class ThemeDef
     Public ReadOnly Property FindFirstClassifyingAttribute As ModelAttrLcodeRefFieldDef
         Get
             For Each a In Attributes
-                If a.FieldRole = ModelAttrDef.FieldRoleType.Сlassifying AndAlso a.FieldModelType = ModelAttrDef.ModelFieldType.AttrLcodeRef Then Return CType(a, ModelAttrLcodeRefFieldDef)
+                If a.FieldRole = ModelAttrDef.FieldRoleType.Classifying AndAlso a.FieldModelType = ModelAttrDef.ModelFieldType.AttrLcodeRef Then Return CType(a, ModelAttrLcodeRefFieldDef)
             Next
             Return Nothing
         End Get

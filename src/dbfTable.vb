@@ -53,7 +53,7 @@ Friend Class dbfTable
     Public ReadOnly Property ClassFieldIndex As Integer
         Get
             For i As Integer = 0 To FieldsDef.Count - 1
-                If FieldsDef(i).AttrDef.ModelAttr.FieldRole = ModelAttrDef.FieldRoleType.Сlassifying Then Return i
+                If FieldsDef(i).AttrDef.ModelAttr.FieldRole = ModelAttrDef.FieldRoleType.Classifying Then Return i
             Next
             Return -1
         End Get
