@@ -23,8 +23,8 @@ Friend Class AttrProcessingClass
 
     End Sub
     '==================================================================================
-    Public Sub TrasnslateModelBaseConditions(ByVal _AddConditions As List(Of ModelAddCondition))
-        ' Each Trasnslate method replaces the list rather than appending to it. A Nothing source
+    Public Sub TranslateModelBaseConditions(ByVal _AddConditions As List(Of ModelAddCondition))
+        ' Each Translate method replaces the list rather than appending to it. A Nothing source
         ' leaves the list empty, so SelectCondition falls back to SplCondition.
         AddConditions = New List(Of AddCondition)
         If _AddConditions IsNot Nothing Then
@@ -36,7 +36,7 @@ Friend Class AttrProcessingClass
         End If
     End Sub
 
-    Public Sub TrasnslateModelTextConditions(ByVal _AddTextConditions As List(Of ModelAddCondition))
+    Public Sub TranslateModelTextConditions(ByVal _AddTextConditions As List(Of ModelAddCondition))
         AddConditions = New List(Of AddCondition)
         If _AddTextConditions IsNot Nothing Then
             For i As Integer = 0 To _AddTextConditions.Count - 1
@@ -47,7 +47,7 @@ Friend Class AttrProcessingClass
         End If
     End Sub
 
-    Public Sub TrasnslateModelNumConditions(ByVal _AddNumConditions As List(Of ModelAddCondition))
+    Public Sub TranslateModelNumConditions(ByVal _AddNumConditions As List(Of ModelAddCondition))
         AddConditions = New List(Of AddCondition)
         If _AddNumConditions IsNot Nothing Then
             For i As Integer = 0 To _AddNumConditions.Count - 1
@@ -56,7 +56,7 @@ Friend Class AttrProcessingClass
         End If
     End Sub
 
-    Public Sub TrasnslateModelLcodeConditions(ByVal _AddLcodeConditions As List(Of ModelAddCondition), ByVal MyLegend As LegendTable)
+    Public Sub TranslateModelLcodeConditions(ByVal _AddLcodeConditions As List(Of ModelAddCondition), ByVal MyLegend As LegendTable)
         AddConditions = New List(Of AddCondition)
         If _AddLcodeConditions IsNot Nothing Then
             For i As Integer = 0 To _AddLcodeConditions.Count - 1
@@ -65,7 +65,7 @@ Friend Class AttrProcessingClass
         End If
     End Sub
 
-    Public Sub TrasnslateModelLegBcodeConditions(ByVal _AddLegBcodeConditions As List(Of ModelAddCondition), ByVal MyEBZ As EBZ)
+    Public Sub TranslateModelLegBcodeConditions(ByVal _AddLegBcodeConditions As List(Of ModelAddCondition), ByVal MyEBZ As EBZ)
         AddConditions = New List(Of AddCondition)
         If _AddLegBcodeConditions IsNot Nothing Then
             For i As Integer = 0 To _AddLegBcodeConditions.Count - 1
@@ -86,7 +86,7 @@ Friend Class AttrProcessingClass
         End If
         If ClassCondIds.Count = 0 Then
             ' AddConditions is only checked for Nothing on this branch. Below it is read directly,
-            ' which holds while it is only set by the constructor and the Trasnslate methods.
+            ' which holds while it is only set by the constructor and the Translate methods.
             If AddConditions Is Nothing OrElse AddConditions.Count = 0 Then
                 Return SplCondition(ModelAddCondition.FieldObligateType.OptionalField)
             End If
@@ -257,7 +257,7 @@ Friend Class LegLcodeFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelLegLcodeFieldDef)
         MyBase.New(_ModelAttr)
-        TrasnslateModelBaseConditions(_ModelAttr.AddConditions)
+        TranslateModelBaseConditions(_ModelAttr.AddConditions)
     End Sub
 
 End Class
@@ -266,12 +266,12 @@ Friend Class LegBcodeFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelLegBcodeFieldDef, ByVal MyEBZ As EBZ)
         MyBase.New(_ModelAttr)
-        TrasnslateModelLegBcodeConditions(_ModelAttr.AddConditions, MyEBZ)
+        TranslateModelLegBcodeConditions(_ModelAttr.AddConditions, MyEBZ)
     End Sub
 
     ''' <summary>
     ''' The DirectCast throws InvalidCastException unless Cond is a LegBcodeCondition. Both
-    ''' TrasnslateModelLegBcodeConditions and SplCondition produce only that type for this checker.
+    ''' TranslateModelLegBcodeConditions and SplCondition produce only that type for this checker.
     ''' </summary>
     Public Overrides Sub SplTest(ByVal fRowField As RowField, Optional ByVal Cond As AddCondition = Nothing)
         If Cond IsNot Nothing Then
@@ -285,7 +285,7 @@ Friend Class LegIdfFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelLegIdfFieldDef)
         MyBase.New(_ModelAttr)
-        TrasnslateModelBaseConditions(_ModelAttr.AddConditions)
+        TranslateModelBaseConditions(_ModelAttr.AddConditions)
     End Sub
 
 End Class
@@ -294,7 +294,7 @@ Friend Class LegTypefFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelLegTypefFieldDef)
         MyBase.New(_ModelAttr)
-        TrasnslateModelBaseConditions(_ModelAttr.AddConditions)
+        TranslateModelBaseConditions(_ModelAttr.AddConditions)
     End Sub
 
 End Class
@@ -303,7 +303,7 @@ Friend Class LegIndexFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelLegIndexFieldDef)
         MyBase.New(_ModelAttr)
-        TrasnslateModelTextConditions(_ModelAttr.AddConditions)
+        TranslateModelTextConditions(_ModelAttr.AddConditions)
     End Sub
 
     Public Overrides Sub SplTest(ByVal fRowField As RowField, Optional ByVal Cond As AddCondition = Nothing)
@@ -321,7 +321,7 @@ Friend Class LegTextFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelLegTextFieldDef)
         MyBase.New(_ModelAttr)
-        TrasnslateModelTextConditions(_ModelAttr.AddConditions)
+        TranslateModelTextConditions(_ModelAttr.AddConditions)
     End Sub
 
     Public Overrides Sub SplTest(ByVal fRowField As RowField, Optional ByVal Cond As AddCondition = Nothing)
@@ -340,7 +340,7 @@ Friend Class MTTextFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelMTTextFieldDef)
         MyBase.New(_ModelAttr)
-        TrasnslateModelTextConditions(_ModelAttr.AddConditions)
+        TranslateModelTextConditions(_ModelAttr.AddConditions)
     End Sub
 
     Public Overrides Sub SplTest(ByVal fRowField As RowField, Optional ByVal Cond As AddCondition = Nothing)
@@ -359,7 +359,7 @@ Friend Class IdFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelIdFieldDef)
         MyBase.New(_ModelAttr)
-        TrasnslateModelBaseConditions(_ModelAttr.AddConditions)
+        TranslateModelBaseConditions(_ModelAttr.AddConditions)
     End Sub
 End Class
 
@@ -367,7 +367,7 @@ Friend Class AttrIdFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelAttrIdFieldDef)
         MyBase.New(_ModelAttr)
-        TrasnslateModelBaseConditions(_ModelAttr.AddConditions)
+        TranslateModelBaseConditions(_ModelAttr.AddConditions)
     End Sub
 
 End Class
@@ -378,7 +378,7 @@ Friend Class AttrIdRefFieldDef
     Public Sub New(ByVal _ModelAttr As ModelAttrIdRefFieldDef)
         MyBase.New(_ModelAttr)
         RefTableID = _ModelAttr.RefTableID
-        TrasnslateModelBaseConditions(_ModelAttr.AddConditions)
+        TranslateModelBaseConditions(_ModelAttr.AddConditions)
     End Sub
 End Class
 
@@ -386,7 +386,7 @@ Friend Class AttrIdObjFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelAttrIdObjFieldDef)
         MyBase.New(_ModelAttr)
-        TrasnslateModelBaseConditions(_ModelAttr.AddConditions)
+        TranslateModelBaseConditions(_ModelAttr.AddConditions)
     End Sub
 
 End Class
@@ -398,7 +398,7 @@ Friend Class AttrLcodeRefFieldDef
         ' Special codes are let through only when the theme flag is set and this field has the
         ' classifying role.
         FlagSplLcode = (myTheme_FlagSplLcode AndAlso _ModelAttr.FieldRole = ModelAttrDef.FieldRoleType.Classifying)
-        TrasnslateModelLcodeConditions(_ModelAttr.AddConditions, MyLegend)
+        TranslateModelLcodeConditions(_ModelAttr.AddConditions, MyLegend)
     End Sub
 
     Public Overrides Sub SplTest(ByVal fRowField As RowField, Optional ByVal Cond As AddCondition = Nothing)
@@ -426,7 +426,7 @@ Friend Class AttrMarkerFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelAttrMarkerFieldDef)
         MyBase.New(_ModelAttr)
-        TrasnslateModelNumConditions(_ModelAttr.AddConditions)
+        TranslateModelNumConditions(_ModelAttr.AddConditions)
     End Sub
 
     Public Overrides Sub SplTest(ByVal fRowField As RowField, Optional ByVal Cond As AddCondition = Nothing)
@@ -445,7 +445,7 @@ Friend Class AttrAzimuthFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelAttrAzimuthFieldDef)
         MyBase.New(_ModelAttr)
-        TrasnslateModelNumConditions(_ModelAttr.AddConditions)
+        TranslateModelNumConditions(_ModelAttr.AddConditions)
     End Sub
 
     Public Overrides Sub SplTest(ByVal fRowField As RowField, Optional ByVal Cond As AddCondition = Nothing)
@@ -479,7 +479,7 @@ Friend Class AttrCellFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelAttrCellFieldDef)
         MyBase.New(_ModelAttr)
-        TrasnslateModelBaseConditions(_ModelAttr.AddConditions)
+        TranslateModelBaseConditions(_ModelAttr.AddConditions)
     End Sub
 
 End Class
@@ -488,7 +488,7 @@ Friend Class AttrIntFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelAttrIntFieldDef)
         MyBase.New(_ModelAttr)
-        TrasnslateModelNumConditions(_ModelAttr.AddConditions)
+        TranslateModelNumConditions(_ModelAttr.AddConditions)
     End Sub
 
     Public Overrides Sub SplTest(ByVal fRowField As RowField, Optional ByVal Cond As AddCondition = Nothing)
@@ -508,7 +508,7 @@ Friend Class AttrDblFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelAttrDblFieldDef)
         MyBase.New(_ModelAttr)
-        TrasnslateModelNumConditions(_ModelAttr.AddConditions)
+        TranslateModelNumConditions(_ModelAttr.AddConditions)
     End Sub
 
     Public Overrides Sub SplTest(ByVal fRowField As RowField, Optional ByVal Cond As AddCondition = Nothing)
@@ -527,7 +527,7 @@ Friend Class AttraDblFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelAttraDblFieldDef)
         MyBase.New(_ModelAttr)
-        TrasnslateModelNumConditions(_ModelAttr.AddConditions)
+        TranslateModelNumConditions(_ModelAttr.AddConditions)
     End Sub
 
     Public Overrides Sub SplTest(ByVal fRowField As RowField, Optional ByVal Cond As AddCondition = Nothing)
@@ -547,7 +547,7 @@ Friend Class AttrTextFieldDef
     Inherits AttrProcessingClass
     Public Sub New(ByVal _ModelAttr As ModelAttrTextFieldDef)
         MyBase.New(_ModelAttr)
-        TrasnslateModelTextConditions(_ModelAttr.AddConditions)
+        TranslateModelTextConditions(_ModelAttr.AddConditions)
     End Sub
 
     Public Overrides Sub SplTest(ByVal fRowField As RowField, Optional ByVal Cond As AddCondition = Nothing)

@@ -19,7 +19,7 @@ Class IdGroups
     Public Sub SortNstrs()
         If Els Is Nothing Then Return
         For Each el As IdGroup In Els
-            el.SortNsts()
+            el.SortNstrs()
         Next
     End Sub
     
@@ -54,7 +54,7 @@ Class IdGroup
         End If
         Return -1
     End Function
-    Public Sub SortNsts()
+    Public Sub SortNstrs()
         If nstrs Is Nothing OrElse nstrs.Count < 2 Then Return
         nstrs.Sort()
     End Sub

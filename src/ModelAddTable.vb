@@ -108,7 +108,7 @@ Class ModelAddTable
             Return NamePrefix + ParentName + NameAddition + NameSuffix
         End Get
     End Property
-    Public ReadOnly Property FindFirstAttrbuteByRole(TagRole As ModelAttrDef.FieldRoleType) As ModelAttrDef
+    Public ReadOnly Property FindFirstAttributeByRole(TagRole As ModelAttrDef.FieldRoleType) As ModelAttrDef
         Get
             For Each a In Attributes
                 If a.FieldRole = TagRole Then Return a

@@ -276,11 +276,11 @@ Friend Class ModelAttrLcodeRefFieldDef
             ' Conditions without parameters, or with parameters of any other type, add
             ' nothing.
             If Cond.ConditionParameters Is Nothing OrElse Not TypeOf Cond.ConditionParameters Is ModelLcodeRestriction Then Continue For
-            For Each BcodeggroupId In CType(Cond.ConditionParameters, ModelLcodeRestriction).BcodeGroupIds
+            For Each BcodeGroupId In CType(Cond.ConditionParameters, ModelLcodeRestriction).BcodeGroupIds
                 ' Duplicates are dropped here, so the order of the result follows the order of
                 ' the conditions. The Contains check is linear, which is fine for short lists.
-                If res.Contains(BcodeggroupId) Then Continue For
-                res.Add(BcodeggroupId)
+                If res.Contains(BcodeGroupId) Then Continue For
+                res.Add(BcodeGroupId)
             Next
         Next
     End Sub

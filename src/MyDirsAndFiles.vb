@@ -91,7 +91,7 @@ Friend Class MyDir
     Public Sub New(_MyPath As String)
         MyPath = _MyPath
         MyName = IO.Path.GetFileName(MyPath)
-        Myparent = IO.Path.GetDirectoryName(MyPath)
+        MyParent = IO.Path.GetDirectoryName(MyPath)
         Processed = False
         BaseName = ""
         NamePars = Nothing
@@ -317,7 +317,7 @@ Friend Class MyFile
         ' MyName excludes the extension, so templates are matched against the bare file name.
         MyName = IO.Path.GetFileNameWithoutExtension(MyPath)
         MyExt = IO.Path.GetExtension(MyPath)
-        Myparent = IO.Path.GetDirectoryName(MyPath)
+        MyParent = IO.Path.GetDirectoryName(MyPath)
         Processed = False
         BaseName = ""
         NamePars = Nothing

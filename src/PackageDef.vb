@@ -8,7 +8,7 @@ Friend Class PackageDef
     Public MandatoryFlag As Boolean = False
     Public BaseName As String = ""
     Public NameTmpl As NameTemplate = New NameTemplate(NameTemplate.PrefixType.None, NameTemplate.MultiPostfixType.None)
-    Public Thems As List(Of ThemeDef) = New List(Of ThemeDef)
+    Public Themes As List(Of ThemeDef) = New List(Of ThemeDef)
     Public AddTables As List(Of ModelAddTable) = New List(Of ModelAddTable)
     '-------------------------------------------------------------------------------------------------------
     'считываение объекта
@@ -36,7 +36,7 @@ Friend Class PackageDef
             If myModel.ErrTxt <> "" Then Return False
         End If
 
-        If Not myModel.XmlReadObjectList(Of ThemeDef)(root, Thems, "themes", "theme", True) Then Return False
+        If Not myModel.XmlReadObjectList(Of ThemeDef)(root, Themes, "themes", "theme", True) Then Return False
         If Not myModel.XmlReadObjectList(Of ModelAddTable)(root, AddTables, "addTables", "table", True) Then Return False
 
         Return True
@@ -46,8 +46,8 @@ Friend Class PackageDef
     Default ReadOnly Property ClassUsedInThemeObjLink(ByVal ClassId As Integer) As Object
         Get
             ' The result is a boxed Boolean: True when any theme of this package uses ClassId.
-            If Thems IsNot Nothing Then
-                For Each th As ThemeDef In Thems
+            If Themes IsNot Nothing Then
+                For Each th As ThemeDef In Themes
                     If th(ClassId) Then Return True
                 Next
             End If
@@ -59,8 +59,8 @@ Friend Class PackageDef
     Public ReadOnly Property GroupUsed(ByVal GroupId As Integer) As Boolean
         Get
             ' A group counts as used if any theme or any additional table refers to it.
-            If Thems IsNot Nothing Then
-                For Each th As ThemeDef In Thems
+            If Themes IsNot Nothing Then
+                For Each th As ThemeDef In Themes
                     If th.GroupUsed(GroupId) Then Return True
                 Next
             End If
@@ -184,8 +184,8 @@ Friend Class PackageDef
             ' Existing theme IDs are collected so FreeID can choose one not in use. The list is
             ' empty when there are no themes.
             Dim LL As List(Of Integer) = New List(Of Integer)
-            If Thems Is Nothing = False Then
-                For Each tm As ThemeDef In Thems
+            If Themes Is Nothing = False Then
+                For Each tm As ThemeDef In Themes
                     LL.Add(tm.ID)
                 Next
             End If
@@ -220,7 +220,7 @@ Friend Class PackageDef
 
         ' The clone shares the same theme and table list objects as this package, so adding or
         ' removing entries through either one changes both.
-        rez.Thems = Thems
+        rez.Themes = Themes
         rez.AddTables = AddTables
 
         Return rez
@@ -256,9 +256,9 @@ Friend Class PackageDef
         ' when added, so later additions to it appear in xc.
         tmp = <themes></themes>
         xc.Add(tmp)
-        If Thems IsNot Nothing Then
-            For lb1 = 0 To Thems.Count - 1
-                tmp.Add(Thems(lb1).putXML)
+        If Themes IsNot Nothing Then
+            For lb1 = 0 To Themes.Count - 1
+                tmp.Add(Themes(lb1).putXML)
             Next
         End If
 
@@ -285,9 +285,9 @@ Friend Class PackageDef
         F.PutStr(obj.BaseName)
         NameTemplate.fPut(F, obj.NameTmpl)
 
-        If F.PutListHeader(obj.Thems) Then
-            For lb = 0 To obj.Thems.Count - 1
-                ThemeDef.fPut(F, obj.Thems(lb))
+        If F.PutListHeader(obj.Themes) Then
+            For lb = 0 To obj.Themes.Count - 1
+                ThemeDef.fPut(F, obj.Themes(lb))
             Next
         End If
         If F.PutListHeader(obj.AddTables) Then
@@ -316,7 +316,7 @@ Friend Class PackageDef
         l1 = F.GetListHeader
         If l1 >= 0 Then
             For lb = 0 To l1 - 1
-                obj.Thems.Add(ThemeDef.fGet(F))
+                obj.Themes.Add(ThemeDef.fGet(F))
             Next
         End If
         l1 = F.GetListHeader

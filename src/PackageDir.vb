@@ -27,8 +27,8 @@ Class PackageDir
         AllShapes = Directory.FindFiles("*.SHP")
         ThemeDirs = New List(Of ThemeDir)
         MissingThemes = New List(Of ThemeDef)
-        For i = 0 To PackDef.Thems.Count - 1
-            Dim ThemeDef As ThemeDef = PackDef.Thems(i)
+        For i = 0 To PackDef.Themes.Count - 1
+            Dim ThemeDef As ThemeDef = PackDef.Themes(i)
             Dim al As MyFiles = AllShapes.ShapesByThemeDef(ThemeDef, Me)
             If al.files.Count = 0 Then
                 If ThemeDef.MandatoryFlag Then

@@ -689,7 +689,7 @@ Class Report
 
     End Sub
 
-    Private Sub WriteSubComponentDirErr(SubCompDir As SubComponentDir, SubCompOwner As String, FlagFictSubcompjnent As Boolean)
+    Private Sub WriteSubComponentDirErr(SubCompDir As SubComponentDir, SubCompOwner As String, FlagFictSubcomponent As Boolean)
         tLevel = SubCompDir.MyLevel.Clone
         Dim SaveLevel As Level = tLevel.Clone
 
@@ -700,7 +700,7 @@ Class Report
         Dim OwnerTxt As String
         ' True for the unnamed subcomponent. It gets no heading, and its packages take the
         ' component's owner text.
-        If FlagFictSubcompjnent Then
+        If FlagFictSubcomponent Then
             OwnerTxt = SubCompOwner
         Else
             OwnerTxt = "субкомпоненты " + SubCompDir.Directory.MyName

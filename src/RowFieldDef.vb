@@ -28,7 +28,7 @@ Class RowFieldDef
     ''' per type. Loose mode accepts text for text types, any of string, double or int for numeric
     ''' attributes and AttrIdObj, and int or double for the rest.
     ''' </summary>
-    Public Shared Function ScrTypeByModelType(ModelType As ModelAttrDef.ModelFieldType, _
+    Public Shared Function SrcTypeByModelType(ModelType As ModelAttrDef.ModelFieldType, _
                                     FlagRigorousTypeCheck As Boolean) As List(Of SrcType)
         Dim RetV As New List(Of SrcType)
         If FlagRigorousTypeCheck Then

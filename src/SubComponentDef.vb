@@ -7,7 +7,7 @@ Class SubComponentDef
     Public BaseName As String = ""
     Public NameTmpl As New NameTemplate(NameTemplate.PrefixType.None, NameTemplate.MultiPostfixType.None)
     Public FlagGeoReferenced As Boolean = True
-    Public DataUnits As DataUntitsType = DataUntitsType.mm
+    Public DataUnits As DataUnitsType = DataUnitsType.mm
     Public PackagesSrc As PackagesSrcType = PackagesSrcType.Base
     Public PackageDefs As List(Of PackageDef) = Nothing
     Public Function Fill(root As XElement, myModel As ModelDef) As Boolean
@@ -48,7 +48,7 @@ Class SubComponentDef
         ' Units are read only for folders that are not geo-referenced. Otherwise DataUnits keeps
         ' its previous value, mm by default.
         If FlagGeoReferenced = False Then
-            DataUnits = String2DataUntitsType(ModelDef.xmlReadString(root, "units"), ParseError)
+            DataUnits = String2DataUnitsType(ModelDef.xmlReadString(root, "units"), ParseError)
             If ParseError Then
                 myModel.ErrTxt = "Ошибка в значении параметра units"
                 Return False
@@ -146,25 +146,25 @@ Class SubComponentDef
         Res.PackageDefs = PackageDefs
         Return Res
     End Function
-    Public Shared Function DataUntitsType2String(val As DataUntitsType) As String
+    Public Shared Function DataUnitsType2String(val As DataUnitsType) As String
         Select Case val
-            Case DataUntitsType.inch : Return "inch"
-            Case DataUntitsType.km : Return "km"
-            Case DataUntitsType.mm : Return "mm"
-            Case DataUntitsType.sm : Return "sm"
+            Case DataUnitsType.inch : Return "inch"
+            Case DataUnitsType.km : Return "km"
+            Case DataUnitsType.mm : Return "mm"
+            Case DataUnitsType.sm : Return "sm"
         End Select
         Return "ERROR"
     End Function
-    Public Shared Function String2DataUntitsType(val As String, ByRef FlagError As Boolean) As DataUntitsType
+    Public Shared Function String2DataUnitsType(val As String, ByRef FlagError As Boolean) As DataUnitsType
         FlagError = False
         Select Case Trim(val)
-            Case "inch" : Return DataUntitsType.inch
-            Case "km" : Return DataUntitsType.km
-            Case "mm" : Return DataUntitsType.mm
-            Case "sm" : Return DataUntitsType.sm
+            Case "inch" : Return DataUnitsType.inch
+            Case "km" : Return DataUnitsType.km
+            Case "mm" : Return DataUnitsType.mm
+            Case "sm" : Return DataUnitsType.sm
         End Select
         FlagError = True
-        Return DataUntitsType.m
+        Return DataUnitsType.m
     End Function
 
     Public Shared Function PackagesSrcType2String(val As PackagesSrcType) As String
@@ -229,7 +229,7 @@ Class SubComponentDef
         If NameTmpl IsNot Nothing Then Root.Add(NameTmpl.putXML)
         ' This matches Fill, which reads units only when geoReferencedFlag is false.
         If FlagGeoReferenced = False Then
-            Root.Add(New XElement(XName.Get("units"), DataUntitsType2String(DataUnits)))
+            Root.Add(New XElement(XName.Get("units"), DataUnitsType2String(DataUnits)))
         End If
         ' Without a package list no packages element is written. An empty list writes an empty
         ' element.
@@ -245,7 +245,7 @@ Class SubComponentDef
     ''' <summary>
     ''' Values are stored as ordinals by fPut and fGet, so new members must go at the end.
     ''' </summary>
-    Public Enum DataUntitsType
+    Public Enum DataUnitsType
         mm
         sm
         m
@@ -272,7 +272,7 @@ Class SubComponentDef
         F.PutStr(obj.BaseName)
         NameTemplate.fPut(F, obj.NameTmpl)
         F.PutBol(obj.FlagGeoReferenced)
-        ' The enum is stored by its ordinal, so reordering DataUntitsType changes the meaning of
+        ' The enum is stored by its ordinal, so reordering DataUnitsType changes the meaning of
         ' saved data.
         F.PutInt(obj.DataUnits)
         If F.PutListHeader(obj.PackageDefs) Then

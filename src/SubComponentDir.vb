@@ -109,15 +109,15 @@ Class SubComponentDir
             ' The divisor is millimetres per data unit, so 0.5 with data in metres gives 0.0005.
             ' Units not listed keep 1 and are treated as millimetres.
             Select Case SubCompDef.DataUnits
-                Case SubComponentDef.DataUntitsType.km
+                Case SubComponentDef.DataUnitsType.km
                     m = 1000 * 1000
-                Case SubComponentDef.DataUntitsType.m
+                Case SubComponentDef.DataUnitsType.m
                     m = 1000
-                Case SubComponentDef.DataUntitsType.inch
+                Case SubComponentDef.DataUnitsType.inch
                     m = 25.4
-                Case SubComponentDef.DataUntitsType.sm
+                Case SubComponentDef.DataUnitsType.sm
                     m = 10
-                Case SubComponentDef.DataUntitsType.mm
+                Case SubComponentDef.DataUnitsType.mm
                     m = 1
             End Select
             Return GeometryPrecision / m

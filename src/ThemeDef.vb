@@ -126,15 +126,15 @@ Class ThemeDef
         Get
             testErr = "" 'Считаем, что ошибок нет
             If Trim(BaseName) = "" Then Return "Не задано базовое имя темы"
-            If srcPack.Thems IsNot Nothing Then
-                For Each a In srcPack.Thems
+            If srcPack.Themes IsNot Nothing Then
+                For Each a In srcPack.Themes
                     If srcTheme IsNot Nothing AndAlso a Is srcTheme Then Continue For 'Проверка чобы не проверял сам себя
                     If Trim(BaseName).ToUpper = Trim(a.BaseName.ToUpper) Then Return "Задано повторяющееся базовое имя темы в текущем пакете"
                 Next
             End If
         End Get
     End Property
-    Public ReadOnly Property FindFirstAttrbuteByRole(TagRole As ModelAttrDef.FieldRoleType) As ModelAttrDef
+    Public ReadOnly Property FindFirstAttributeByRole(TagRole As ModelAttrDef.FieldRoleType) As ModelAttrDef
         Get
             For Each a In Attributes
                 If a.FieldRole = TagRole Then Return a

@@ -310,7 +310,7 @@ Friend Class dbfTable
             Next
             For i As Integer = 0 To FieldsDef.Count - 1
                 Dim F As RowFieldDef = FieldsDef(i)
-                Dim ScrT As List(Of RowFieldDef.SrcType) = RowFieldDef.ScrTypeByModelType(F.AttrDef.ModelAttr.FieldModelType, FlagRigorousTypeCheck)
+                Dim SrcT As List(Of RowFieldDef.SrcType) = RowFieldDef.SrcTypeByModelType(F.AttrDef.ModelAttr.FieldModelType, FlagRigorousTypeCheck)
                 F.indx = New List(Of Integer)
                 F.Names = New List(Of String)
                 If F.AttrDef.ModelAttr.MultiField Then
@@ -343,9 +343,9 @@ Friend Class dbfTable
                     If F.indx(j) <> -1 Then
                         Dim FlagTypeOK As Boolean = False
 
-                        For k As Integer = 0 To ScrT.Count
-                            If k = ScrT.Count Then Exit For
-                            Select Case ScrT(k)
+                        For k As Integer = 0 To SrcT.Count
+                            If k = SrcT.Count Then Exit For
+                            Select Case SrcT(k)
                                 Case RowFieldDef.SrcType.tStr
                                     If dbf.Fields(F.indx(j)).FieldType = MapTools.ShapeLib.DBFFieldType.FTString Then
                                         FlagTypeOK = True
