@@ -74,7 +74,7 @@ Class LegendTable
     ''' <summary>
     ''' Builds the same two MT fields as MTModelAttrs, wrapped as processing definitions.
     ''' </summary>
-    Shared Function MTAttrs__() As List(Of AttrProcessingClass)
+    Shared Function MTAttrs() As List(Of AttrProcessingClass)
         Dim RetV As New List(Of AttrProcessingClass)
         Dim MyModelIdAttr As New ModelIdFieldDef("idF")
         Dim MyM_IdMT_attr As New IdFieldDef(MyModelIdAttr)

@@ -397,7 +397,7 @@ Friend Class MyFiles
         Return TempMyFiles
     End Function
 
-    Public Function DBFsByTModelAddTable(TbDef As ModelAddTable, ParentName As String) As MyFiles
+    Public Function DBFsByModelAddTable(TbDef As ModelAddTable, ParentName As String) As MyFiles
         Dim tempDirsList As List(Of MyFile)
         tempDirsList = New List(Of MyFile)
         For Each curFile As MyFile In files

@@ -47,7 +47,7 @@ Class PackageDir
         For i = 0 To PackDef.AddTables.Count - 1
             Dim AddTable As ModelAddTable = PackDef.AddTables(i)
             ' The package folder name is part of the match.
-            Dim al As MyFiles = AllDbfs.DBFsByTModelAddTable(AddTable, Directory.MyName)
+            Dim al As MyFiles = AllDbfs.DBFsByModelAddTable(AddTable, Directory.MyName)
             If al.files.Count = 0 Then
                 If AddTable.MandatoryFlag Then
                     MissingAddTables.Add(AddTable)
