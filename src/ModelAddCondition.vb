@@ -180,7 +180,7 @@ Class ModelAddCondition
         Dim fieldObl As FieldObligateType
         Dim fError As Boolean
         Dim res = Nothing
-        Dim bcodeGroupId As Integer
+        Dim conditionId As Integer
         Dim ConditionType As ModelAddConditionType
         Select Case root.Name.LocalName
             Case "addCondition"
@@ -199,8 +199,7 @@ Class ModelAddCondition
         End Select
 
         ' Идентификатор
-        myModel.ErrTxt = ModelDef.xmlReadInt(bcodeGroupId, root, "id")
-        ' The id is read into bcodeGroupId and becomes the IdCondition of the result.
+        myModel.ErrTxt = ModelDef.xmlReadInt(conditionId, root, "id")
         If myModel.ErrTxt <> "" Then Return Nothing
 
         ' Obligate flag
@@ -219,7 +218,7 @@ Class ModelAddCondition
         Select Case ConditionType
             Case ModelAddConditionType.BaseClass
                 ' A base condition ignores any parameter element.
-                Return New ModelAddCondition(bcodeGroupId, fieldObl)
+                Return New ModelAddCondition(conditionId, fieldObl)
             Case ModelAddConditionType.ModelLcodeConditionClass
                 Dim lcoderestriction As ModelLcodeRestriction = Nothing
                 If cngCondParam IsNot Nothing Then
@@ -231,7 +230,7 @@ Class ModelAddCondition
                     lcoderestriction = New ModelLcodeRestriction(subroot,myModel)
                     If myModel.ErrTxt <> "" Then Return Nothing
                 End If
-                Return New ModelLcodeCondition(bcodeGroupId, fieldObl, lcoderestriction)
+                Return New ModelLcodeCondition(conditionId, fieldObl, lcoderestriction)
 
             Case ModelAddConditionType.ModelLegBcodeConditionClass
                 Dim bcoderestriction As ModelBcodeRestriction = Nothing
@@ -244,7 +243,7 @@ Class ModelAddCondition
                     bcoderestriction = New ModelBcodeRestriction(subroot, myModel)
                     If myModel.ErrTxt <> "" Then Return Nothing
                 End If
-                Return New ModelLegBcodeCondition(bcodeGroupId, fieldObl, bcoderestriction)
+                Return New ModelLegBcodeCondition(conditionId, fieldObl, bcoderestriction)
             Case ModelAddConditionType.ModelNumConditionClass
                 Dim numRestriction As ModelNumDef = Nothing
                 If cngCondParam IsNot Nothing Then
@@ -256,14 +255,14 @@ Class ModelAddCondition
                     numRestriction = New ModelNumDef(subroot,myModel)
                     If myModel.ErrTxt <> "" Then Return Nothing
                 End If
-                Return New ModelNumCondition(bcodeGroupId, fieldObl, numRestriction)
+                Return New ModelNumCondition(conditionId, fieldObl, numRestriction)
             Case ModelAddConditionType.ModelTextConditionClass
                 Dim txtFormat As ModelTxtFormat = Nothing
                 If cngCondParam IsNot Nothing Then
                     txtFormat = New ModelTxtFormat(cngCondParam,myModel)
                     If myModel.ErrTxt <> "" Then Return Nothing
                 End If
-                Return New ModelTextCondition(bcodeGroupId, fieldObl, txtFormat)
+                Return New ModelTextCondition(conditionId, fieldObl, txtFormat)
         End Select
 
         Return res

@@ -341,10 +341,10 @@ Class ModelDef
     ' Возвращаемое: тот же ErrTxt
     Shared Function xmlReadDblOrUndef(ByRef Value As Double, ByRef notSpecified As Boolean,
                                       ByVal root As XElement, ByVal Name As String) As String
-        Dim ThemeObjLinkEl As XElement = GetElByName(root, Name)
-        If ThemeObjLinkEl IsNot Nothing Then
+        Dim ValueEl As XElement = GetElByName(root, Name)
+        If ValueEl IsNot Nothing Then
             notSpecified = False
-            Dim ErrTxt As String = string2dbl(ThemeObjLinkEl.Value, Value)
+            Dim ErrTxt As String = string2dbl(ValueEl.Value, Value)
             If ErrTxt <> "" Then Return Name + " - " + ErrTxt
         Else
             ' When the element is missing, Value is left untouched, so the caller's preset value
@@ -375,10 +375,10 @@ Class ModelDef
     ' Возвращаемое: тот же ErrTxt
     Shared Function xmlReadIntOrUndef(ByRef Value As Int32, ByRef notSpecified As Boolean,
                                       ByVal root As XElement, ByVal Name As String) As String
-        Dim ThemeObjLinkEl As XElement = GetElByName(root, Name)
-        If ThemeObjLinkEl IsNot Nothing Then
+        Dim ValueEl As XElement = GetElByName(root, Name)
+        If ValueEl IsNot Nothing Then
             notSpecified = False
-            Dim ErrTxt As String = string2int(ThemeObjLinkEl.Value, Value)
+            Dim ErrTxt As String = string2int(ValueEl.Value, Value)
             If ErrTxt <> "" Then Return Name + " - " + ErrTxt
         Else
             notSpecified = True
@@ -407,10 +407,10 @@ Class ModelDef
     ' Возвращаемое: тот же ErrTxt
     Shared Function xmlReadBoolOrUndef(ByRef Value As Boolean, ByRef notSpecified As Boolean,
                                        ByVal root As XElement, ByVal Name As String) As String
-        Dim ThemeObjLinkEl As XElement = GetElByName(root, Name)
-        If ThemeObjLinkEl IsNot Nothing Then
+        Dim ValueEl As XElement = GetElByName(root, Name)
+        If ValueEl IsNot Nothing Then
             notSpecified = False
-            Dim ErrTxt As String = string2bool(ThemeObjLinkEl.Value, Value)
+            Dim ErrTxt As String = string2bool(ValueEl.Value, Value)
             If ErrTxt <> "" Then Return Name + " - " + ErrTxt
         Else
             notSpecified = True
@@ -423,9 +423,9 @@ Class ModelDef
     ' Входные: root - элемент для опроса состояния xmlElement, Name - название xmlElement
     ' Возвращаемое: строка
     Shared Function xmlReadString(ByVal root As XElement, ByVal Name As String) As String
-        Dim ThemeObjLinkEl As XElement = GetElByName(root, Name)
+        Dim ValueEl As XElement = GetElByName(root, Name)
         ' A missing element and an empty one both give "".
-        If ThemeObjLinkEl IsNot Nothing Then Return Trim(ThemeObjLinkEl.Value)
+        If ValueEl IsNot Nothing Then Return Trim(ValueEl.Value)
         Return ""
     End Function
 

@@ -378,40 +378,40 @@ Friend Class MyFiles
     End Sub
 
     Public Function ShapesByThemeDef(Theme As ThemeDef, ParentPack As PackageDir) As MyFiles
-        Dim tempDirsList As List(Of MyFile)
-        tempDirsList = New List(Of MyFile)
+        Dim tempFilesList As List(Of MyFile)
+        tempFilesList = New List(Of MyFile)
         For Each curFile As MyFile In files
             ' Files already claimed by an earlier theme or table definition are skipped, so a file
             ' is assigned at most once.
             If curFile.Processed Then
                 'do nothing
             ElseIf curFile.Matches(Theme, ParentPack) Then
-                tempDirsList.Add(curFile)
+                tempFilesList.Add(curFile)
             Else
                 'do nothing
             End If
         Next
 
         Dim TempMyFiles As New MyFiles
-        TempMyFiles.files = tempDirsList
+        TempMyFiles.files = tempFilesList
         Return TempMyFiles
     End Function
 
     Public Function DBFsByModelAddTable(TbDef As ModelAddTable, ParentName As String) As MyFiles
-        Dim tempDirsList As List(Of MyFile)
-        tempDirsList = New List(Of MyFile)
+        Dim tempFilesList As List(Of MyFile)
+        tempFilesList = New List(Of MyFile)
         For Each curFile As MyFile In files
             If curFile.Processed Then
                 'do nothing
             ElseIf curFile.Matches(TbDef, ParentName) Then
-                tempDirsList.Add(curFile)
+                tempFilesList.Add(curFile)
             Else
                 'do nothing
             End If
         Next
 
         Dim TempMyFiles As New MyFiles
-        TempMyFiles.files = tempDirsList
+        TempMyFiles.files = tempFilesList
         Return TempMyFiles
     End Function
 

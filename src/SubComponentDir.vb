@@ -21,32 +21,32 @@ Class SubComponentDir
         AllDirs = _sDirs
         PackageDirs = New List(Of PackageDir)
         MissingPackages = New List(Of PackageDef)
-        Dim points As List(Of PackageDef) = New List(Of PackageDef)
+        Dim PackDefs As List(Of PackageDef) = New List(Of PackageDef)
         ' Base uses the component's list object itself. BasePlus builds a new list with the base
         ' definitions first. A list that is Nothing leaves the set empty.
         Select Case SubCompDef.PackagesSrc
             Case SubComponentDef.PackagesSrcType.Base
                 If CompDir.CompDef.BasePackageDefs IsNot Nothing Then
-                    points = CompDir.CompDef.BasePackageDefs
+                    PackDefs = CompDir.CompDef.BasePackageDefs
                 End If
             Case SubComponentDef.PackagesSrcType.BasePlus
                 If CompDir.CompDef.BasePackageDefs IsNot Nothing Then
                     For Each packDef In CompDir.CompDef.BasePackageDefs
-                        points.Add(packDef)
+                        PackDefs.Add(packDef)
                     Next
                 End If
                 If SubCompDef.PackageDefs IsNot Nothing Then
                     For Each packDef In SubCompDef.PackageDefs
-                        points.Add(packDef)
+                        PackDefs.Add(packDef)
                     Next
                 End If
             Case SubComponentDef.PackagesSrcType.OnlyOwn
                 If SubCompDef.PackageDefs IsNot Nothing Then
-                    points = SubCompDef.PackageDefs
+                    PackDefs = SubCompDef.PackageDefs
                 End If
         End Select
-        For i = 0 To points.Count - 1
-            Dim PackDef As PackageDef = points(i)
+        For i = 0 To PackDefs.Count - 1
+            Dim PackDef As PackageDef = PackDefs(i)
             Dim ps As MyDirs = AllDirs.FoldersByPackDef(PackDef, Me)
             ' Subcomponents with VrezFlag never record missing packages; an empty match then adds
             ' nothing.
@@ -57,7 +57,7 @@ Class SubComponentDir
             Else
                 ps.SortByBaseNameAndNN()
                 For j = 0 To ps.dirs.Count - 1
-                    ' PackNmb is the definition's position in points, not j, so all folders of one
+                    ' PackNmb is the definition's position in PackDefs, not j, so all folders of one
                     ' definition share it.
                     PackageDirs.Add(New PackageDir(ps.dirs.Item(j), Me, PackDef, i))
                 Next

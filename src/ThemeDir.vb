@@ -331,34 +331,34 @@ Friend Class ThemeDir
             Dim ObjLink As ThemeObjLink = TmDef.BorderRefs.ObjLinks(i)
             Dim ObjFilter = ObjLink.MyObjFilter
             Dim srcGrs As List(Of ThemeRefObjects) = ObjLink.LinkedObjects
-            Dim BcodeId = OIDs.AttrName
-            Dim BcgropId As String
+            Dim SrcFilterAttrName = OIDs.AttrName
+            Dim SrcGrFilter As String
             ' An empty object filter selects all objects of the theme.
             If ObjFilter.Count = 0 Then
-                BcgropId = OIDs(Nothing)
+                SrcGrFilter = OIDs(Nothing)
             Else
-                BcgropId = OIDs(ObjFilter)
+                SrcGrFilter = OIDs(ObjFilter)
             End If
-            If BcgropId <> "Nothing" Then
+            If SrcGrFilter <> "Nothing" Then
                 ' ActualLinks.ObjLinks(i) is read for the i-th border link, so both lists must be
                 ' in the same order.
-                SetErrorsPhase3ForSrcGr(testPar, BcodeId, BcgropId, ErrFileNames, srcGrs, ActualLinks.ObjLinks(i).LinkedObjects)
+                SetErrorsPhase3ForSrcGr(testPar, SrcFilterAttrName, SrcGrFilter, ErrFileNames, srcGrs, ActualLinks.ObjLinks(i).LinkedObjects)
             End If
         Next
         If ErrFileNames.Count > 0 Then
-            Dim tip1 As myError.MyErrType
-            Dim tip3 As myError.MyErrLevel
+            Dim ErrType As myError.MyErrType
+            Dim ErrLevel As myError.MyErrLevel
 
             If TmDef.GeomType = ThemeDef.ThemeGeomType.Line Then
-                tip1 = myError.MyErrType.Polygon2BorderNotFind
-                tip3 = myError.MyErrLevel.ServeError
+                ErrType = myError.MyErrType.Polygon2BorderNotFind
+                ErrLevel = myError.MyErrLevel.ServeError
             Else
-                tip1 = myError.MyErrType.Border2PolygonNotFind
-                tip3 = myError.MyErrLevel.ServeError
+                ErrType = myError.MyErrType.Border2PolygonNotFind
+                ErrLevel = myError.MyErrLevel.ServeError
             End If
             ' One summary error is added, then one GeomResInfo for each error file from the
             ' groups.
-            Errors.AddError(New myError(myError.MyTestLevel.Theme, tip3, tip1, ""))
+            Errors.AddError(New myError(myError.MyTestLevel.Theme, ErrLevel, ErrType, ""))
             For j = 0 To ErrFileNames.Count - 1
                 Errors.AddError(New myError(myError.MyTestLevel.Theme, myError.MyErrLevel.NoError, myError.MyErrType.GeomResInfo, ErrFileNames(j)))
             Next

@@ -523,10 +523,10 @@ Friend Class dbfTable
         If IsUniqueID AndAlso IdentifyingIndx >= 0 AndAlso FieldsDef(IdentifyingIndx).indx(0) >= 0 Then
             'Èùåì äóáëè â ïîëå çíà÷åíèÿ ID
             Dim LI As Id_nstr_list = GetIdList(IdentifyingIndx, True, True)
-            Dim j As IdGroups = LI.UniqueTest()
-            j.SortNstrs()
-            If Not j.IsNull Then
-                For Each IDgr As IdGroup In j.Els
+            Dim DupGroups As IdGroups = LI.UniqueTest()
+            DupGroups.SortNstrs()
+            If Not DupGroups.IsNull Then
+                For Each IDgr As IdGroup In DupGroups.Els
                     ' Starting at 1 leaves the first row of each group as OK. Only the later rows
                     ' become NonUniqueId, so a reference to a duplicated ID still resolves to one
                     ' row.
