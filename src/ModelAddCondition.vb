@@ -30,8 +30,8 @@ Class ModelAddCondition
     End Enum
 
     ''' <summary>
-    ''' Ordinals are the type numbers each restriction's fPut writes first (bcode 1, number 3, text
-    ''' 4). fGet in this class reads that number back as this enum.
+    ''' Ordinals are the type numbers each restriction's fPut writes first. fGet in this class reads
+    ''' that number back as this enum.
     ''' </summary>
     Enum ModelConditionParameterType
         None
@@ -335,16 +335,16 @@ Class ModelAddCondition
         F.PutInt(obj.FieldObligate)
         ' определение типа - предка
         If TypeOf obj Is ModelLegBcodeCondition Then
-            ' Codes 1 to 4 are ModelAddConditionType ordinals, which fGet maps back to subclasses.
-            F.PutInt(1)
+            ' fGet maps the ModelAddConditionType code back to the subclass.
+            F.PutInt(ModelAddConditionType.ModelLegBcodeConditionClass)
         ElseIf TypeOf obj Is ModelLcodeCondition Then
-            F.PutInt(2)
+            F.PutInt(ModelAddConditionType.ModelLcodeConditionClass)
         ElseIf TypeOf obj Is ModelNumCondition Then
-            F.PutInt(3)
+            F.PutInt(ModelAddConditionType.ModelNumConditionClass)
         ElseIf TypeOf obj Is ModelTextCondition Then
-            F.PutInt(4)
+            F.PutInt(ModelAddConditionType.ModelTextConditionClass)
         Else
-            F.PutInt(0)
+            F.PutInt(ModelAddConditionType.BaseClass)
         End If
 
         ' запись Condition

@@ -79,7 +79,7 @@ Class ModelBcodeRestriction
     Shared Sub fPut(F As PutGet, obj As ModelBcodeRestriction)
         Dim i As Integer
         ' ModelAddCondition.fGet reads this number back, not fGet here.
-        F.PutInt(1)   ' номер типа
+        F.PutInt(ModelAddCondition.ModelConditionParameterType.ModelBcodeRestrictionClass)   ' номер типа
         If F.PutListHeader(obj.BcodeGroupIds) Then
             For i = 0 To obj.BcodeGroupIds.Count - 1
                 F.PutInt(obj.BcodeGroupIds(i))

@@ -97,7 +97,7 @@ Class ModelNumDef
     Shared Sub fPut(F As PutGet, obj As ModelNumDef)
         ' ModelAddCondition.fGet reads this number before calling fGet here, which does not read
         ' it again.
-        F.PutInt(3)   ' номер типа
+        F.PutInt(ModelAddCondition.ModelConditionParameterType.ModelNumDefClass)   ' номер типа
         If Not F.PutIsObjectNothing(obj.Min) Then
             ' Each bound is written as null marker, then True for Integer or False for Double,
             ' then the value. fGet reads them in the same order.

@@ -38,7 +38,7 @@ Class ModelTxtFormat
     ''' <param name="obj">сурукрура</param>
     Shared Sub fPut(F As PutGet, obj As ModelTxtFormat)
         ' ModelAddCondition.fGet reads this number back, not fGet here.
-        F.PutInt(4)   ' номер типа
+        F.PutInt(ModelAddCondition.ModelConditionParameterType.ModelTxtFormatClass)   ' номер типа
         F.PutInt(obj.FormatType)
     End Sub
 

@@ -79,7 +79,7 @@ Friend Class ModelLcodeRestriction
 
     Public Shared Sub fPut(ByVal F As PutGet, ByVal obj As ModelLcodeRestriction)
         Dim I As Integer
-        F.PutInt(2)
+        F.PutInt(ModelAddCondition.ModelConditionParameterType.ModelLcodeRestrictionClass)
         If Not F.PutListHeader(obj.BcodeGroupIds) Then Return
         For I = 0 To obj.BcodeGroupIds.Count - 1
             F.PutInt(obj.BcodeGroupIds.Item(I))
@@ -242,8 +242,8 @@ Friend Class NameTemplate
             Dim Res As Integer
 
             Res = 0
-            If PrefixTp <> PrefixType.None Then Res += 1
-            If Tmplt.Count > 0 Then Res += 10
+            If PrefixTp <> PrefixType.None Then Res += CommonType.OnlyWithPrefix
+            If Tmplt.Count > 0 Then Res += CommonType.OnlyWithPostfix
 
             Return Res
         End Get
