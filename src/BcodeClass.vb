@@ -51,8 +51,7 @@ Class BcodeClass
         root.Add(New XElement(xnGeometry, "none"))
         root.Add(New XElement(xnComment, "Comment"))
 
-        el = root
-        el = New XElement(el)
+        el = New XElement(root)
         el.Elements("id").Value = Trim(Str(Me.ID))
         el.Elements("geomType").Value = EBZel.GeometryType2String(Me.ClassGeomType)
         ' The comment is trimmed on write, so surrounding spaces do not round-trip.

@@ -154,7 +154,6 @@ Class ComponentDir
         End If
         Dim SatEr As String
         For i = 0 To MissingSubComponents.Count - 1
-            SatEr = ""
             SatEr = MissingSubComponents(i).BaseName
             Errors.AddError(New myError(myError.MyTestLevel.Component, myError.MyErrLevel.ServeError, myError.MyErrType.MissingSubComponent, SatEr))
         Next

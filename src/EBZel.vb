@@ -66,8 +66,7 @@ Class EBZel
     ''' its own comparer, so both must agree.
     ''' </summary>
     Public Shared Function CompareBcode(x As EBZel, y As EBZel) As Integer
-        Dim i As Integer = 0
-        i = x.Bcode - y.Bcode
+        Dim i As Integer = x.Bcode - y.Bcode
         If i = 0 Then Return 0
         If i > 0 Then Return 1
         Return -1
@@ -105,8 +104,7 @@ Class EBZel
         root.Add(New XElement(xnGeometry, "None"))
         root.Add(New XElement(xnClass, "0"))
 
-        el = root
-        el = New XElement(el)
+        el = New XElement(root)
         ' Str puts a leading space before non-negative numbers, for example Str(42) = " 42",
         ' so Trim is needed.
         el.Elements("bcode").Value = Trim(Str(Me.Bcode))

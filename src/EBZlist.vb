@@ -51,8 +51,7 @@ Class EBZlist
         Implements IComparer(Of EBZel)
 
         Public Function Compare(x As EBZel, y As EBZel) As Integer Implements IComparer(Of EBZel).Compare
-            Dim i As Integer = 0
-            i = x.Bcode - y.Bcode
+            Dim i As Integer = x.Bcode - y.Bcode
             If i = 0 Then Return 0
             If i > 0 Then Return 1
             Return -1

@@ -162,8 +162,6 @@ Public Class Form1
 
     Private Sub FindSrcButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FindSrcButton.Click
 
-        Dim ModelPath As Boolean = False
-
         FolderBrowserDialog1.Description = "Указать папку, содержащую исходные данные"
         FolderBrowserDialog1.ShowNewFolderButton = False
 
@@ -451,7 +449,7 @@ WTM00:
                     End If
                 Next
                 If Not bFounded Then
-                    tModels.Add(New TestModelStatus(String.Copy(ModelPath)))
+                    tModels.Add(New TestModelStatus(ModelPath))
                 End If
             End If
 
@@ -596,8 +594,6 @@ nD:
         Parameters.MapInspectorCnfPath = Path.GetDirectoryName(Parameters.EBZFilePath) + "\" + Path.GetFileNameWithoutExtension(Parameters.EBZFilePath) + " Rules.xml"
         Parameters.TestModels = New List(Of TestModelStatus)
         Parameters.TestPath = ""
-
-        ProgramStatus = pStatus.Start
 
         ProgramStatus = pStatus.Start
         ResetWindow()

@@ -45,8 +45,7 @@ Class IdGroup
     ''' Compares only Id. List.Sort is unstable, so groups with equal ids end up in no fixed order.
     ''' </summary>
     Public Shared Function CompareID(x As IdGroup, y As IdGroup) As Integer
-        Dim Cmp_Val = 0
-        Cmp_Val = x.Id - y.Id
+        Dim Cmp_Val = x.Id - y.Id
         If Cmp_Val = 0 Then
             Return 0
         ElseIf Cmp_Val > 0 Then

@@ -50,8 +50,7 @@ Class Id_nstr
     ''' before (7, row 1).
     ''' </summary>
     Public Shared Function CompareID(x As Id_nstr, y As Id_nstr) As Integer
-        Dim Cmp_Val = 0
-        Cmp_Val = x.Id - y.Id
+        Dim Cmp_Val = x.Id - y.Id
         If Cmp_Val = 0 Then Cmp_Val = x.nstr - y.nstr
         If Cmp_Val = 0 Then
             Return 0

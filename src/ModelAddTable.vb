@@ -139,7 +139,6 @@ Class ModelAddTable
     End Function
     Public Function putXML() As XElement
         Dim x As XElement = Nothing, x1 As XElement = Nothing, x2 As XElement = Nothing
-        x2 = Nothing
         x1 = <table>
                  <id>0</id>
                  <type></type>

@@ -60,7 +60,6 @@ Class ModelDef
         Me.New()
         Dim xroot As XElement
         Dim xx As XElement = Nothing
-        Dim FlagError As Boolean = False
         ' The root element name is not checked. A missing file or malformed XML throws instead of
         ' setting ErrTxt.
         Dim XDoc As XDocument = XDocument.Load(XMLpath)

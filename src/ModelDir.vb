@@ -66,7 +66,6 @@ Class ModelDir
     Friend Sub SetStartErrors()
         Dim SatEr As String
         For i = 0 To MissingComponents.Count - 1
-            SatEr = ""
             SatEr = MissingComponents(i).BaseName
             Errors.AddError(New myError(myError.MyTestLevel.Model, myError.MyErrLevel.ServeError, myError.MyErrType.MissingComponent, SatEr))
         Next

@@ -19,7 +19,6 @@ Class ModelNumDef
         Me.New()
         Dim subroot As XElement
         Dim resType As String
-        Dim fError As Boolean = False
         resType = ""
         subroot = Nothing
 

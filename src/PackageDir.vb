@@ -97,14 +97,12 @@ Class PackageDir
         AddTbTables.Process(myError.MyTestLevel.Package)
 
         For i = 0 To MissingAddTables.Count - 1
-            Dim satEr As String = ""
             ' The names of missing tables are built from the package base name.
-            satEr = MissingAddTables(i).BaseName(PackDef.BaseName)
+            Dim satEr As String = MissingAddTables(i).BaseName(PackDef.BaseName)
             Errors.AddError(New myError(myError.MyTestLevel.Package, myError.MyErrLevel.ServeError, myError.MyErrType.MissingAddTable, satEr))
         Next
         For i = 0 To MissingThemes.Count - 1
-            Dim satEr As String = ""
-            satEr = MissingThemes(i).BaseName
+            Dim satEr As String = MissingThemes(i).BaseName
             Errors.AddError(New myError(myError.MyTestLevel.Package, myError.MyErrLevel.ServeError, myError.MyErrType.MissingTheme, satEr))
         Next
     End Sub

@@ -85,9 +85,6 @@ Class Report
         b.ParagraphFormat.ClearFormatting()
         b.Font.ClearFormatting()
         b.ParagraphFormat.StyleName = "Normal"
-        b.ParagraphFormat.ClearFormatting()
-        b.Font.ClearFormatting()
-        b.ParagraphFormat.StyleName = "Normal"
         b.ParagraphFormat.Alignment = ParagraphAlignment.Center
         b.Font.Color = Drawing.Color.Black
         b.Font.Size = 12
@@ -230,7 +227,6 @@ Class Report
     ''' </summary>
     Private Sub WriteSubComponentDir(SubCompDir As SubComponentDir, SubCompIndent As Double, Optional SubCompOwner As String = "")
         SubCompDir.MyLevel = tLevel.Clone
-        Dim SaveLevel As Level = tLevel.Clone
 
         b.ParagraphFormat.ClearFormatting()
         b.Font.ClearFormatting()
@@ -565,7 +561,6 @@ Class Report
         ' Takes the number stored on the node during WriteModelStruct instead of counting again.
         ' Errors therefore carry the same numbers as in the structure listing.
         tLevel = CompDir.MyLevel.Clone
-        Dim SaveLevel As Level = tLevel.Clone
 
         Dim OwnerTxt = "компоненты " + CompDir.Directory.MyName
 
@@ -691,7 +686,6 @@ Class Report
 
     Private Sub WriteSubComponentDirErr(SubCompDir As SubComponentDir, SubCompOwner As String, FlagFictSubcomponent As Boolean)
         tLevel = SubCompDir.MyLevel.Clone
-        Dim SaveLevel As Level = tLevel.Clone
 
         b.ParagraphFormat.ClearFormatting()
         b.Font.ClearFormatting()

@@ -133,7 +133,6 @@ Class SubComponentDir
     Public Sub SetStartErrors()
         Dim satEr As String
         For i = 0 To MissingPackages.Count - 1
-            satEr = ""
             satEr = MissingPackages(i).BaseName
             Errors.AddError(New myError(myError.MyTestLevel.Package, myError.MyErrLevel.ServeError, myError.MyErrType.MissingPackage, satEr))
         Next

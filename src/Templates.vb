@@ -577,8 +577,7 @@ Friend Class NameTemplate
     Public Function NameParse(ByVal srcName As String, ByVal BaseName As String, ByVal resPar As TmpltParameters) As Boolean
         Dim TmpStr As String, Pos As Integer, ValS As String, ValStr As String
 
-        TmpStr = String.Copy(srcName)
-        TmpStr = TmpStr.ToUpper()
+        TmpStr = srcName.ToUpper()
         resPar.NN = New List(Of Integer)
         resPar.Scale = 0
         resPar.CompName = ""

@@ -326,7 +326,6 @@ Class ThemeDef
 
     Public Function putXML() As XElement
         Dim x As XElement = Nothing, x1 As XElement = Nothing, x2 As XElement = Nothing
-        x2 = Nothing
         ' The template fixes the order of child elements. Its placeholder values are all
         ' overwritten below.
         x1 = <theme>

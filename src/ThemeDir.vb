@@ -369,10 +369,8 @@ Friend Class ThemeDir
         'Граничные линии
         Dim ErrName1, ErrName2, ErrName3 As String
 
-        Dim IdFieldName = OIDs.AttrName
-        Dim FilterList1 As String = String.Copy(SrcGrFilter)
         ' The "Nothing" string means no source objects match this group's filter.
-        If FilterList1 = "Nothing" Then Exit Sub
+        If SrcGrFilter = "Nothing" Then Exit Sub
 
         Dim ResDirectory As String
         Dim Buf = rBuffer(testPar.GeometryPrecision)
@@ -504,7 +502,7 @@ Friend Class AddTableDirs
         For Each el In Els
             ' The highest numeric level is taken as the most severe. With no tables, the result is
             ' NoError.
-            res = CType(Math.Max(CInt(res), CInt(el.Errors.MaxErrLevel)), myError.MyErrLevel)
+            res = Math.Max(res, el.Errors.MaxErrLevel)
         Next
         Return res
     End Function

@@ -68,15 +68,6 @@ Friend Class ThemeRef
     End Function
 
     Public Function putXML() As XElement
-        Dim n As XName
-
-        Dim Srv As XNamespace = ""
-
-        Dim n_themeRef = Srv.GetName("themeRef") 'имя тега элемента
-        Dim n_topoFlag = Srv.GetName("topoFlag") 'имя тега
-        Dim n_themeId = Srv.GetName("themeId")
-        Dim n_packageId = Srv.GetName("packageId")
-
         'XML-схема (пример)
         Dim res1 = _
             <themeRef>
@@ -152,7 +143,6 @@ Friend Class ThemeRefObjects
     ''' <param name="myModel">Модель-владелец (для вывода сообщения об ошибке)</param>
     Public Function Fill(ByVal root As XElement, ByVal myModel As ModelDef) As Boolean
 
-        Dim res As Boolean = False
         Dim itm As XElement = Nothing
 
         ' ThemeRef reads the themeRef child of root and reports through ErrTxt, which is
@@ -307,7 +297,6 @@ Friend Class ThemeObjLink
     ''' <param name="myModel">Модель-владелец (для вывода сообщения об ошибке)</param>
     Public Function Fill(ByVal root As XElement, ByVal myModel As ModelDef) As Boolean
 
-        Dim res As Boolean = False
         Dim itm As XElement = Nothing
 
         itm = ModelDef.GetElByName(root, "myFilter")

@@ -50,14 +50,6 @@ Friend Class TmpltEl_NN
     End Function
 
     Public Overrides Function putXML() As XElement
-        Dim n As XName
-
-        Dim Srv As XNamespace = ""
-
-        Dim n_tmpEl_NN = Srv.GetName("tmpltEl_NN") 'имя тега элемента
-        Dim n_prefix = Srv.GetName("prefix") 'имя тега
-        Dim n_obligate = Srv.GetName("obligate") 'имя тега
-
         'XML-схема (пример)
         Dim res1 = _
             <tmpltEl_NN>
@@ -114,14 +106,6 @@ Friend Class TmpltEl_Scale
     End Function
 
     Public Overrides Function putXML() As XElement
-        Dim n As XName
-
-        Dim Srv As XNamespace = ""
-
-        Dim n_tmpEl_Scale = Srv.GetName("tmpltEl_Scale") 'имя тега элемента
-        Dim n_prefix = Srv.GetName("prefix") 'имя тега
-        Dim n_obligate = Srv.GetName("obligate") 'имя тега
-
         'XML-схема (пример)
         Dim res1 = _
             <tmpltEl_Scale>
@@ -176,14 +160,6 @@ Friend Class TmpltEl_CompName
     End Function
 
     Public Overrides Function putXML() As XElement
-        Dim n As XName
-
-        Dim Srv As XNamespace = ""
-
-        Dim n_tmpEl_CompName = Srv.GetName("tmpltEl_CompName") 'имя тега элемента
-        Dim n_prefix = Srv.GetName("prefix") 'имя тега
-        Dim n_obligate = Srv.GetName("obligate") 'имя тега
-
         'XML-схема (пример)
         Dim res1 = _
             <tmpltEl_CompName>

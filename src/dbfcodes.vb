@@ -138,7 +138,7 @@ Class dBF
                             NativeValue = valInt
 
                         Case RowFieldDef.TargetType.Dbl
-                            Dim numberString As String = String.Copy(valStr)
+                            Dim numberString As String = valStr
                             ' This is the same separator normalisation as in NumDef.SelectNumber.
                             If Not FlagRusNum Then
                                 numberString = numberString.Replace(".", ",")
@@ -152,8 +152,7 @@ Class dBF
                             NativeValue = valDbl
 
                         Case RowFieldDef.TargetType.Log
-                            Dim LogStr As String = String.Copy(valStr)
-                            LogStr = Trim(LogStr).ToUpper
+                            Dim LogStr As String = Trim(valStr).ToUpper
                             ' Only "T" or "F", in either case, is accepted; anything else is
                             ' ErrorValue.
                             If LogStr = "T" Then
