@@ -298,7 +298,7 @@ Friend Class dbfTable
     Friend Function Open(ByVal FlagRigorousTypeCheck As Boolean) As TabStatusType
 
         If dbf.Open() Then
-            'Ïîëó÷åíèå ñïèñêà ïîëåé
+            'Получение списка полей
             'Drop AttrId-fields
             For i As Integer = FieldsDef.Count - 1 To 0 Step -1
                 Dim F As RowFieldDef = FieldsDef(i)
@@ -521,7 +521,7 @@ Friend Class dbfTable
         ' column exists with a valid type. It must run before references are resolved, because
         ' ProcessReference matches only OK IDs.
         If IsUniqueID AndAlso IdentifyingIndx >= 0 AndAlso FieldsDef(IdentifyingIndx).indx(0) >= 0 Then
-            'Èùåì äóáëè â ïîëå çíà÷åíèÿ ID
+            'Ищем дубли в поле значения ID
             Dim LI As Id_nstr_list = GetIdList(IdentifyingIndx, True, True)
             Dim DupGroups As IdGroups = LI.UniqueTest()
             DupGroups.SortNstrs()
@@ -678,7 +678,7 @@ Friend Class dbfTable
     End Sub
 
     Public Sub ProcessReference(IdRefIndx As Integer, RefTab As AddDbfTable)
-        '//Òåñòèðóåì ïåðâè÷íûå ñâÿçè
+        '//Тестируем первичные связи
         Dim RefError As RowField.FieldStatus = RowField.FieldStatus.NotProcessed
         ' The checks go in order of severity: no such table, file missing, file empty, and no
         ' identifying field.
