@@ -152,10 +152,10 @@ Class ComponentDir
             CompLegend = New LegendTable(LegPath, Model.refParameters.FlagDOSLegend, Model.refParameters.FlagRusNumLegend, Model.refParameters.FlagRigorousTypeCheck, Model.Model.MyEBZ, CompDef.LegendType, CompDef.LegendBcodeRestriction, CompDef.LegendIndexConditions, MTTbTables.Els)
             CompLegend.Process(LegErrors, myError.MyTestLevel.Component, Model.refParameters.FlagRigorousTypeCheck)
         End If
-        Dim SatEr As String
+        Dim ErrName As String
         For i = 0 To MissingSubComponents.Count - 1
-            SatEr = MissingSubComponents(i).BaseName
-            Errors.AddError(New myError(myError.MyTestLevel.Component, myError.MyErrLevel.ServeError, myError.MyErrType.MissingSubComponent, SatEr))
+            ErrName = MissingSubComponents(i).BaseName
+            Errors.AddError(New myError(myError.MyTestLevel.Component, myError.MyErrLevel.ServeError, myError.MyErrType.MissingSubComponent, ErrName))
         Next
     End Sub
     Friend Sub SetEndErrors()

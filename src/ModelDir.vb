@@ -64,10 +64,10 @@ Class ModelDir
     End Function
 
     Friend Sub SetStartErrors()
-        Dim SatEr As String
+        Dim ErrName As String
         For i = 0 To MissingComponents.Count - 1
-            SatEr = MissingComponents(i).BaseName
-            Errors.AddError(New myError(myError.MyTestLevel.Model, myError.MyErrLevel.ServeError, myError.MyErrType.MissingComponent, SatEr))
+            ErrName = MissingComponents(i).BaseName
+            Errors.AddError(New myError(myError.MyTestLevel.Model, myError.MyErrLevel.ServeError, myError.MyErrType.MissingComponent, ErrName))
         Next
     End Sub
     Friend Function kSubComponents() As Integer

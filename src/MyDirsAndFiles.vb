@@ -51,16 +51,16 @@ Friend Class AddTableDir
 
     Friend Function Convert2AddDbfTable(par As BackGroundParameter, MyEBZ As EBZ, MyLegend As LegendTable, Optional ByVal FlagSetDos As Boolean = False) As AddDbfTable
         Dim adt As AddDbfTable
-        Dim pfd As Boolean
+        Dim FlagDos As Boolean
         Dim tempLprocAttrs As List(Of AttrProcessingClass)
         adt = New AddDbfTable(TbDef, Nothing)
         ' The table shares this folder's error collection, so errors reported during conversion
         ' appear in MaxErrLevel here too.
         adt.Errors = Errors
-        pfd = par.FlagDOSLegend
+        FlagDos = par.FlagDOSLegend
         ' The DOS legend setting applies only when the caller asks for it and the background
         ' parameters also enable it.
-        If Not FlagSetDos Then pfd = False
+        If Not FlagSetDos Then FlagDos = False
         tempLprocAttrs = New List(Of AttrProcessingClass)
         Dim j As Integer
         Dim tempAttrProcessingClass As AttrProcessingClass
@@ -72,7 +72,7 @@ Friend Class AddTableDir
             tempAttrProcessingClass = AttrProcessingClass.Translate2AttrProcessingClass(AttrDef, MyEBZ, MyLegend, False)
             tempLprocAttrs.Add(tempAttrProcessingClass)
         Next
-        adt.TB = New dbfTable(dbfFile.MyPath, pfd, True, par.FlagRigorousTypeCheck, TbDef.TabType, tempLprocAttrs, MyEBZ, MyLegend, Nothing)
+        adt.TB = New dbfTable(dbfFile.MyPath, FlagDos, True, par.FlagRigorousTypeCheck, TbDef.TabType, tempLprocAttrs, MyEBZ, MyLegend, Nothing)
         Return adt
     End Function
 

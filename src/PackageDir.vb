@@ -98,12 +98,12 @@ Class PackageDir
 
         For i = 0 To MissingAddTables.Count - 1
             ' The names of missing tables are built from the package base name.
-            Dim satEr As String = MissingAddTables(i).BaseName(PackDef.BaseName)
-            Errors.AddError(New myError(myError.MyTestLevel.Package, myError.MyErrLevel.ServeError, myError.MyErrType.MissingAddTable, satEr))
+            Dim ErrName As String = MissingAddTables(i).BaseName(PackDef.BaseName)
+            Errors.AddError(New myError(myError.MyTestLevel.Package, myError.MyErrLevel.ServeError, myError.MyErrType.MissingAddTable, ErrName))
         Next
         For i = 0 To MissingThemes.Count - 1
-            Dim satEr As String = MissingThemes(i).BaseName
-            Errors.AddError(New myError(myError.MyTestLevel.Package, myError.MyErrLevel.ServeError, myError.MyErrType.MissingTheme, satEr))
+            Dim ErrName As String = MissingThemes(i).BaseName
+            Errors.AddError(New myError(myError.MyTestLevel.Package, myError.MyErrLevel.ServeError, myError.MyErrType.MissingTheme, ErrName))
         Next
     End Sub
 

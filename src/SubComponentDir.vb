@@ -131,10 +131,10 @@ Class SubComponentDir
         Return MaxErr
     End Function
     Public Sub SetStartErrors()
-        Dim satEr As String
+        Dim ErrName As String
         For i = 0 To MissingPackages.Count - 1
-            satEr = MissingPackages(i).BaseName
-            Errors.AddError(New myError(myError.MyTestLevel.Package, myError.MyErrLevel.ServeError, myError.MyErrType.MissingPackage, satEr))
+            ErrName = MissingPackages(i).BaseName
+            Errors.AddError(New myError(myError.MyTestLevel.Package, myError.MyErrLevel.ServeError, myError.MyErrType.MissingPackage, ErrName))
         Next
 
     End Sub
