@@ -343,8 +343,7 @@ Friend Class dbfTable
                     If F.indx(j) <> -1 Then
                         Dim FlagTypeOK As Boolean = False
 
-                        For k As Integer = 0 To SrcT.Count
-                            If k = SrcT.Count Then Exit For
+                        For k As Integer = 0 To SrcT.Count - 1
                             Select Case SrcT(k)
                                 Case RowFieldDef.SrcType.tStr
                                     If dbf.Fields(F.indx(j)).FieldType = MapTools.ShapeLib.DBFFieldType.FTString Then

@@ -333,8 +333,6 @@ Class dBF
 
                 Case ModelAttrDef.ModelFieldType.AttrCell
 
-                    Dim strCell As String = NativeValue
-
                 Case ModelAttrDef.ModelFieldType.AttrInt
 
                 Case ModelAttrDef.ModelFieldType.AttrDbl
@@ -357,7 +355,7 @@ Class dBF
 
                             Dim mn As Double = valDbl
 
-                            NativeValue = New NumDef(mx, mn)
+                            NativeValue = New NumDef(mn, mx)
 
                         Case MapTools.ShapeLib.DBFFieldType.FTInteger
 
@@ -365,7 +363,7 @@ Class dBF
 
                             Dim mn As Double = valInt
 
-                            NativeValue = New NumDef(mx, mn)
+                            NativeValue = New NumDef(mn, mx)
 
                     End Select
 
@@ -397,11 +395,7 @@ Class dBF
 
                 Case ModelAttrDef.ModelFieldType.LegIndex
 
-                    Dim strIndex As String = NativeValue
-
                 Case ModelAttrDef.ModelFieldType.LegText
-
-                    Dim strText As String = NativeValue
 
 
             End Select
