@@ -312,10 +312,10 @@ Friend Class BcodeGroup
 
         If ClassIds IsNot Nothing Then
             x = s1.Element("classIds")
-            For XXX = 0 To ClassIds.Count - 1
+            For k = 0 To ClassIds.Count - 1
                 ' Each class id becomes its own <id> child, which is the form the XML constructor
                 ' reads back through xmlReadIntList with "id".
-                x.Add(New XElement("id", Trim(Str(ClassIds(XXX)))))
+                x.Add(New XElement("id", Trim(Str(ClassIds(k)))))
             Next
         End If
 
@@ -326,10 +326,10 @@ Friend Class BcodeGroup
         If F.PutIsObjectNothing(obj) Then Return True
         F.PutInt(obj.Id)
         F.PutStr(obj.Name)
-        Dim xxx As Integer
+        Dim k As Integer
         If F.PutListHeader(obj.ClassIds) Then
-            For xxx = 0 To obj.ClassIds.Count - 1
-                F.PutInt(obj.ClassIds(xxx))
+            For k = 0 To obj.ClassIds.Count - 1
+                F.PutInt(obj.ClassIds(k))
             Next
         End If
         Return False
@@ -343,12 +343,12 @@ Friend Class BcodeGroup
         res.Id = F.GetInt()
         res.Name = F.GetStr()
 
-        Dim xxx, n As Integer
+        Dim k, n As Integer
         res.ClassIds = Nothing
         n = F.GetListHeader()
         If n >= 0 Then
             res.ClassIds = New List(Of Integer)
-            For xxx = 0 To n - 1
+            For k = 0 To n - 1
                 res.ClassIds.Add(F.GetInt())
             Next
         End If

@@ -125,10 +125,10 @@ Friend Class ThemeDir
                             Errors.AddError(New myError(myError.MyTestLevel.Theme, myError.MyErrLevel.ServeError, myError.MyErrType.PrjProjectedType, ""))
                             NotForGeomTest = True
                         Case GeoWKT.PRJType.NotProjected
-                            Dim GC As GEOGCS = WKT.ResPar
+                            Dim GeoCS As GEOGCS = WKT.ResPar
                             ' The unit name must be exactly "Degree". The comparison is
                             ' case-sensitive.
-                            If GC.Angular_unit Is Nothing OrElse GC.Angular_unit.Name Is Nothing OrElse GC.Angular_unit.Name.Name <> "Degree" Then
+                            If GeoCS.Angular_unit Is Nothing OrElse GeoCS.Angular_unit.Name Is Nothing OrElse GeoCS.Angular_unit.Name.Name <> "Degree" Then
                                 Errors.AddError(New myError(myError.MyTestLevel.Theme, myError.MyErrLevel.ServeError, myError.MyErrType.PrjWithErrorUnits, ""))
                                 NotForGeomTest = True
                             End If
