@@ -95,24 +95,24 @@ Class ModelAddCondition
     Function Clone() As ModelAddCondition
         If TypeOf Me Is ModelNumCondition Then
             If Me.ConditionParameters Is Nothing Then Return New ModelNumCondition(Me.IdCondition, Me.FieldObligate)
-            Dim pp As ModelNumDef = (CType(Me.ConditionParameters, ModelNumDef))
+            Dim pp As ModelNumDef = CType(Me.ConditionParameters, ModelNumDef)
             Return New ModelNumCondition(Me.IdCondition, Me.FieldObligate, pp.Clone)
 
         ElseIf TypeOf Me Is ModelTextCondition Then
             If Me.ConditionParameters Is Nothing Then Return New ModelTextCondition(Me.IdCondition, Me.FieldObligate)
-            Dim pp As ModelTxtFormat = (CType(Me.ConditionParameters, ModelTxtFormat))
+            Dim pp As ModelTxtFormat = CType(Me.ConditionParameters, ModelTxtFormat)
             Return New ModelTextCondition(Me.IdCondition, Me.FieldObligate, pp.Clone)
 
         ElseIf TypeOf Me Is ModelLegBcodeCondition Then
 
             If Me.ConditionParameters Is Nothing Then Return New ModelLegBcodeCondition(Me.IdCondition, Me.FieldObligate)
-            Dim pp As ModelBcodeRestriction = (CType(Me.ConditionParameters, ModelBcodeRestriction))
+            Dim pp As ModelBcodeRestriction = CType(Me.ConditionParameters, ModelBcodeRestriction)
             Return New ModelLegBcodeCondition(Me.IdCondition, Me.FieldObligate, pp.Clone)
 
         ElseIf TypeOf Me Is ModelLcodeCondition Then
 
             If Me.ConditionParameters Is Nothing Then Return New ModelLcodeCondition(Me.IdCondition, Me.FieldObligate)
-            Dim pp As ModelLcodeRestriction = (CType(Me.ConditionParameters, ModelLcodeRestriction))
+            Dim pp As ModelLcodeRestriction = CType(Me.ConditionParameters, ModelLcodeRestriction)
             Return New ModelLcodeCondition(Me.IdCondition, Me.FieldObligate, pp.Clone)
 
         Else
